@@ -1,0 +1,80 @@
+Option Strict On
+Option Explicit On
+Partial Class CtlColorField
+   Inherits System.Windows.Forms.Panel
+
+    'Das Formular überschreibt den Löschvorgang, um die Komponentenliste zu bereinigen.
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Wird vom Windows Form-Designer benötigt.
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents btnMore As System.Windows.Forms.Button
+    Friend WithEvents ctlPanel As System.Windows.Forms.Panel
+    Friend WithEvents ctlText As System.Windows.Forms.TextBox
+
+    'Hinweis: Die folgende Prozedur ist für den Windows Form-Designer erforderlich.
+    'Das Bearbeiten ist mit dem Windows Form-Designer möglich.  
+    'Das Bearbeiten mit dem Code-Editor ist nicht möglich.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.btnMore = New System.Windows.Forms.Button()
+        Me.ctlPanel = New System.Windows.Forms.Panel()
+        Me.ctlText = New System.Windows.Forms.TextBox()
+        Me.SuspendLayout()
+        '
+        'btnMore
+        '
+        Me.btnMore.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnMore.BackColor = com.sap.bi.et.wad.WADServices.WADPropertyGridColors.cBGMoreButtonFill
+        Me.btnMore.FlatStyle = com.sap.bi.et.wad.WADServices.WADPropertyGridColors.cBGMoreButtonFlatStyle
+        Me.btnMore.Font = New System.Drawing.Font(com.sap.bi.et.wad.wadconst.GlobalConst.Fonts.EnhancedFontFamily, 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnMore.Location = New System.Drawing.Point(183, 0)
+        Me.btnMore.Name = "btnMore"
+        Me.btnMore.Size = New System.Drawing.Size(15, 15)
+        Me.btnMore.TabIndex = 5
+        Me.btnMore.Text = "."
+        Me.btnMore.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        '
+        'ctlPanel
+        '
+        Me.ctlPanel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.ctlPanel.Font = New System.Drawing.Font(com.sap.bi.et.wad.wadconst.GlobalConst.Fonts.EnhancedFontFamily, 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(177, Byte))
+        Me.ctlPanel.Location = New System.Drawing.Point(0, 0)
+        Me.ctlPanel.Name = "ctlDD"
+        Me.ctlPanel.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.ctlPanel.Size = New System.Drawing.Size(14, 14)
+        Me.ctlPanel.TabIndex = 9
+        '
+        'ctlText
+        '
+        Me.ctlText.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ctlText.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.ctlText.Font = New System.Drawing.Font(com.sap.bi.et.wad.wadconst.GlobalConst.Fonts.EnhancedFontFamily, 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ctlText.Location = New System.Drawing.Point(16, 0)
+        Me.ctlText.Multiline = False
+        Me.ctlText.ReadOnly = False
+        Me.ctlText.Name = "ctlText"
+        Me.ctlText.Size = New System.Drawing.Size(167, 16)
+        Me.ctlText.TabIndex = 20
+        Me.ctlText.Text = "Text"
+        '
+        'ctlColorField
+        '
+        Me.BackColor = com.sap.bi.et.wad.WADServices.WADPropertyGridColors.cBGColorColumnHeadLabel
+        Me.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.Controls.Add(Me.btnMore)
+        Me.Controls.Add(Me.ctlText)
+        Me.Controls.Add(Me.ctlPanel)
+        Me.Name = "ctlColorField"
+        Me.Size = New System.Drawing.Size(200, 16)
+        Me.ResumeLayout(False)
+
+    End Sub
+End Class
