@@ -76,7 +76,7 @@ Partial Public Class CtlCollectionLine
 #Region " Implementation of  IWADParameterUC"
 
 
-    Friend ReadOnly Property UC() As System.Windows.Forms.Control
+    Friend ReadOnly Property UC() As System.Windows.Forms.Control Implements IWADParameterUC.UC
         Get
             Return Me
         End Get

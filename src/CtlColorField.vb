@@ -23,9 +23,9 @@ Partial Public Class CtlColorField
    ''' </summary>
    Private mInitializing As Boolean = True
 
-    Friend Event PostUpdate As IWADParameterUC.PostUpdateEventHandler
-    Friend Event PriorUpdate As IWADParameterUC.PriorUpdateEventHandler
-    Friend Event DisplayParameterExplanation As IWADParameterUC.DisplayParameterExplanationEventHandler
+    Friend Event PostUpdate As IWADParameterUC.PostUpdateEventHandler Implements IWADParameterUC.PostUpdate
+    Friend Event PriorUpdate As IWADParameterUC.PriorUpdateEventHandler Implements IWADParameterUC.PriorUpdate
+    Friend Event DisplayParameterExplanation As IWADParameterUC.DisplayParameterExplanationEventHandler Implements IWADParameterUC.DisplayParameterExplanation
 
    Private mAttributeVal As IWADParameterUC
 
@@ -52,13 +52,13 @@ Partial Public Class CtlColorField
         RaiseEvent PostUpdate(Me, New IPUCUpdateChangeEventArgs(Me, CType(e, Control), CType(eTag, WADcParameterInstance)))
     End Sub
 
-    Friend ReadOnly Property UC() As Control
+    Friend ReadOnly Property UC() As Control Implements IWADParameterUC.UC
         Get
             Return Me
         End Get
     End Property
 
-    Friend Event UCSizeChanged As IWADParameterUC.UCSizeChangedEventHandler
+    Friend Event UCSizeChanged As IWADParameterUC.UCSizeChangedEventHandler Implements IWADParameterUC.UCSizeChanged
 #End Region
 
 

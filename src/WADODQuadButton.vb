@@ -294,6 +294,7 @@ Friend Interface IWADParameterUC
     Property Height() As Integer
     ReadOnly Property CanXShrink() As Boolean
     ReadOnly Property CanYShrink() As Boolean
+    ReadOnly Property UC() As System.Windows.Forms.Control
     ''' <summary>
     ''' Height comes before width in this signature.
     ''' </summary>

@@ -47,9 +47,9 @@ Public Class WADctlParameterField
 
 #Region " IWADParameterUC Events "
 
-    Friend Event PostUpdate As IWADParameterUC.PostUpdateEventHandler
-    Friend Event PriorUpdate As IWADParameterUC.PriorUpdateEventHandler
-    Friend Event DisplayParameterExplanation As IWADParameterUC.DisplayParameterExplanationEventHandler
+    Friend Event PostUpdate As IWADParameterUC.PostUpdateEventHandler Implements IWADParameterUC.PostUpdate
+    Friend Event PriorUpdate As IWADParameterUC.PriorUpdateEventHandler Implements IWADParameterUC.PriorUpdate
+    Friend Event DisplayParameterExplanation As IWADParameterUC.DisplayParameterExplanationEventHandler Implements IWADParameterUC.DisplayParameterExplanation
 
     ''' <summary>
     ''' The event is re-raised with this field as sender, so listeners see the row rather than the
@@ -106,13 +106,13 @@ Public Class WADctlParameterField
 
     'IWADParameterUC implementation
 
-    Friend ReadOnly Property UC() As Control
+    Friend ReadOnly Property UC() As Control Implements IWADParameterUC.UC
         Get
             UC = Me
         End Get
     End Property
 
-    Friend Event UCSizeChanged As IWADParameterUC.UCSizeChangedEventHandler
+    Friend Event UCSizeChanged As IWADParameterUC.UCSizeChangedEventHandler Implements IWADParameterUC.UCSizeChanged
 
     ''' <summary>
     ''' Rows are always 16 pixels high. The getter ignores the real size, and the setter accepts
@@ -291,7 +291,7 @@ Public Class WADctlParameterField
         End Set
     End Property
 
-    Public Property EctlPanel() As System.Windows.Forms.Panel
+    Public Property EctlPanel() As System.Windows.Forms.Panel Implements WADfieldctlServices.IWADFieldCtl.EctlPanel
         Get
             Return Me.ctlPanel
         End Get
@@ -300,7 +300,7 @@ Public Class WADctlParameterField
         End Set
     End Property
 
-    Public Property EctlText() As WADctlQSTextBox
+    Public Property EctlText() As WADctlQSTextBox Implements WADfieldctlServices.IWADFieldCtl.EctlText
         Get
             Return Me.ctlText
         End Get
@@ -309,7 +309,7 @@ Public Class WADctlParameterField
         End Set
     End Property
 
-    Public Property EctlTSDD() As WADctlTSDDComboBox
+    Public Property EctlTSDD() As WADctlTSDDComboBox Implements WADfieldctlServices.IWADFieldCtl.EctlTSDD
         Get
             Return Me.ctlTSDD
         End Get

@@ -155,7 +155,7 @@ Public Class WADctlParameterLine
             , iAsSubDialog, iFirstColWidth, iLevel)
         End If
     End Function
-    Friend ReadOnly Property UC() As Control
+    Friend ReadOnly Property UC() As Control Implements IWADParameterUC.UC
         Get
             Return Me
         End Get
@@ -419,7 +419,7 @@ Public Class WADctlParameterLine
         End Set
     End Property
 
-    Friend Property EctlPanel() As System.Windows.Forms.Panel
+    Friend Property EctlPanel() As System.Windows.Forms.Panel Implements WADfieldctlServices.IWADFieldCtl.EctlPanel
         Get
             Return ctlPanel
         End Get
@@ -428,7 +428,7 @@ Public Class WADctlParameterLine
         End Set
     End Property
 
-    Friend Property EctlText() As WADctlQSTextBox
+    Friend Property EctlText() As WADctlQSTextBox Implements WADfieldctlServices.IWADFieldCtl.EctlText
         Get
             Return ctlText
         End Get
@@ -437,7 +437,7 @@ Public Class WADctlParameterLine
         End Set
     End Property
 
-    Friend Property EctlTSDD() As WADctlTSDDComboBox
+    Friend Property EctlTSDD() As WADctlTSDDComboBox Implements WADfieldctlServices.IWADFieldCtl.EctlTSDD
         Get
             Return ctlTSDD
         End Get

@@ -449,7 +449,7 @@ Public Class WADctlTSDDListBox
                     CType(Me.Tag, System.Xml.XmlElement).SetAttribute("text", Text)
                 Catch ex As Exception
                     Global.com.sap.bi.et.common.appl.Log.Debug.Fail("WHY", "")
-                    Global.com.sap.bi.et.common.appl.Log.Debug.Exception("$", ex)
+                    Global.com.sap.bi.et.common.appl.Log.Debug.Exception(ex, "$")
                 End Try
             End If
 

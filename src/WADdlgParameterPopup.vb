@@ -49,9 +49,9 @@ Partial Public Class WADdlgParameterPopup
         SetNode(iParam, False)
     End Sub
 
-    Friend Event PostUpdate As IWADParameterUC.PostUpdateEventHandler
-    Friend Event PriorUpdate As IWADParameterUC.PriorUpdateEventHandler
-    Friend Event DisplayParameterExplanation As IWADParameterUC.DisplayParameterExplanationEventHandler
+    Friend Event PostUpdate As IWADParameterUC.PostUpdateEventHandler Implements IWADParameterUC.PostUpdate
+    Friend Event PriorUpdate As IWADParameterUC.PriorUpdateEventHandler Implements IWADParameterUC.PriorUpdate
+    Friend Event DisplayParameterExplanation As IWADParameterUC.DisplayParameterExplanationEventHandler Implements IWADParameterUC.DisplayParameterExplanation
     Friend Sub EchoDisplayParameterExplanation(ByVal e As Object, args As IParameterExplanationEventArgs)
         RaiseEvent DisplayParameterExplanation(Me, args)
     End Sub
@@ -75,7 +75,7 @@ Partial Public Class WADdlgParameterPopup
         RaiseEvent PostUpdate(Me, New IPUCUpdateChangeEventArgs(Me, CType(e, Control), DirectCast(eTag, WADcParameterInstance)))
     End Sub
 
-    Friend ReadOnly Property UC() As System.Windows.Forms.Control
+    Friend ReadOnly Property UC() As System.Windows.Forms.Control Implements IWADParameterUC.UC
         Get
             ' The form itself serves as the control for IWADParameterUC.
             UC = Me
@@ -83,7 +83,7 @@ Partial Public Class WADdlgParameterPopup
     End Property
 
 
-    Friend Event UCSizeChanged As IWADParameterUC.UCSizeChangedEventHandler
+    Friend Event UCSizeChanged As IWADParameterUC.UCSizeChangedEventHandler Implements IWADParameterUC.UCSizeChanged
 
 
     ''' <summary>

@@ -20,6 +20,9 @@ Partial Friend Class WADfieldctlServices
         ''' </summary>
         Property EctlColField() As CtlColorField
         Property EctlCheck() As WADctlQSCheckBox
+        Property EctlText() As WADctlQSTextBox
+        Property EctlTSDD() As WADctlTSDDComboBox
+        Property EctlPanel() As Panel
         Property EbtnMoreFH() As Button
         Property mPSParameter() As WADServices.WADcParameterInstance
         ReadOnly Property EWidth As Integer

@@ -11,7 +11,7 @@ Imports PSParameterSet = com.sap.bi.et.wad.WADServices.PSParameterSet
 
 Public Class ctlChoiceVertical
     Inherits System.Windows.Forms.UserControl
-    Implements com.sap.bi.et.wad.WADServices.IWADParameterUC
+    Implements IWADParameterUC
 
     Dim mPSParameter As com.sap.bi.et.wad.WADServices.WADcParameterInstance
     Public mFirstColWidthRec As Integer = 100
@@ -96,15 +96,15 @@ Public Class ctlChoiceVertical
         End Set
     End Property
 
-    Friend ReadOnly Property UC() As Control
+    Friend ReadOnly Property UC() As Control Implements IWADParameterUC.UC
         Get
             Return Me
         End Get
     End Property
 
-    Friend Event UCSizeChanged As IWADParameterUC.UCSizeChangedEventHandler
+    Friend Event UCSizeChanged As IWADParameterUC.UCSizeChangedEventHandler Implements IWADParameterUC.UCSizeChanged
 
-    Public Shadows Property Height() As Integer Implements com.sap.bi.et.wad.WADServices.IWADParameterUC.Height
+    Public Shadows Property Height() As Integer Implements IWADParameterUC.Height
         Get
             Return MyBase.Height
         End Get
@@ -118,7 +118,7 @@ Public Class ctlChoiceVertical
         End Set
     End Property
 
-    Public Shadows Property Width() As Integer Implements com.sap.bi.et.wad.WADServices.IWADParameterUC.Width
+    Public Shadows Property Width() As Integer Implements IWADParameterUC.Width
         Get
             Return MyBase.Width
         End Get
@@ -127,25 +127,25 @@ Public Class ctlChoiceVertical
         End Set
     End Property
 
-    Public ReadOnly Property CanXShrink() As Boolean Implements com.sap.bi.et.wad.WADServices.IWADParameterUC.CanXShrink
+    Public ReadOnly Property CanXShrink() As Boolean Implements IWADParameterUC.CanXShrink
         Get
             Return True
         End Get
     End Property
 
-    Public ReadOnly Property CanYShrink() As Boolean Implements com.sap.bi.et.wad.WADServices.IWADParameterUC.CanYShrink
+    Public ReadOnly Property CanYShrink() As Boolean Implements IWADParameterUC.CanYShrink
         Get
             Return True
         End Get
     End Property
 
-    Public Sub ForceReSize(ByVal iWidth As Integer, ByVal iheight As Integer) Implements com.sap.bi.et.wad.WADServices.IWADParameterUC.ForceReSize
+    Public Sub ForceReSize(ByVal iWidth As Integer, ByVal iheight As Integer) Implements IWADParameterUC.ForceReSize
 
     End Sub
 
-    Friend Event PostUpdate As IWADParameterUC.PostUpdateEventHandler
-    Friend Event PriorUpdate As IWADParameterUC.PriorUpdateEventHandler
-    Friend Event DisplayParameterExplanation As IWADParameterUC.DisplayParameterExplanationEventHandler
+    Friend Event PostUpdate As IWADParameterUC.PostUpdateEventHandler Implements IWADParameterUC.PostUpdate
+    Friend Event PriorUpdate As IWADParameterUC.PriorUpdateEventHandler Implements IWADParameterUC.PriorUpdate
+    Friend Event DisplayParameterExplanation As IWADParameterUC.DisplayParameterExplanationEventHandler Implements IWADParameterUC.DisplayParameterExplanation
 
     ''' <summary>
     ''' Listeners get this group as the sender, and the arguments pass through unchanged.
@@ -259,7 +259,7 @@ Public Class ctlChoiceVertical
             Me.SetHeightFrommYP()
             btnExpand.Image = PropColors.cImgExpand
             btnExpand.Tag = "+"
-            BExRegistryServices.RegistrySetBool("WAD\Expansion", mPSParameter.ParamName, False)
+            BExRegistryServices.RegistrySetBool("WAD\Expansion", mPSParameter.ExpansionKey, False)
             RaiseEvent UCSizeChanged()
         ElseIf (CStr(btnExpand.Tag) = "x") Then
             Log.Debug.Assert(False, "Should not happen", "")
@@ -276,7 +276,7 @@ Public Class ctlChoiceVertical
             MyBase.Height = Me.mExpandedHeight
             btnExpand.Image = PropColors.cImgExpanded
             btnExpand.Tag = "-"
-            BExRegistryServices.RegistrySetBool("WAD\Expansion", mPSParameter.ParamName, True)
+            BExRegistryServices.RegistrySetBool("WAD\Expansion", mPSParameter.ExpansionKey, True)
             RaiseEvent UCSizeChanged()
         End If
         Me.MakeExpansionDescription()
@@ -293,14 +293,14 @@ Public Class ctlChoiceVertical
     ''' A new choice value can change the set of children, so the group is rebuilt while the busy
     ''' indicator shows.
     ''' </summary>
-    Private Sub mChoiceLine_PostUpdate(ByVal e As Object, ByVal eArgs As com.sap.bi.et.wad.WADServices.IPUCUpdateChangeEventArgs) Handles mChoiceLine.PostUpdate
+    Private Sub mChoiceLine_PostUpdate(ByVal e As Object, ByVal eArgs As IPUCUpdateChangeEventArgs) Handles mChoiceLine.PostUpdate
         BExSBMgr.StartBusy(BExTrace.APPPrefix)
         AlignChoiceChildrenAndControls()
         Me.SetExpansionState()
         BExSBMgr.StopBusy(BExTrace.APPPrefix)
     End Sub
 
-    Private Sub mChoiceLine_DisplayParameterExplanation(ByVal eSender As Object, ByVal iExplanation As com.sap.bi.et.wad.WADServices.IParameterExplanationEventArgs) Handles mChoiceLine.DisplayParameterExplanation
+    Private Sub mChoiceLine_DisplayParameterExplanation(ByVal eSender As Object, ByVal iExplanation As IParameterExplanationEventArgs) Handles mChoiceLine.DisplayParameterExplanation
         RaiseEvent DisplayParameterExplanation(eSender, iExplanation)
     End Sub
 
@@ -372,7 +372,7 @@ Public Class ctlChoiceVertical
     End Sub
 
 
-    Private Sub RefreshControl() Implements com.sap.bi.et.wad.WADServices.IWADParameterUC.RefreshControl
+    Private Sub RefreshControl() Implements IWADParameterUC.RefreshControl
         Me.pnlPropPanel.RefreshControl()
 
     End Sub
@@ -382,7 +382,7 @@ Public Class ctlChoiceVertical
     ''' After this mPSParameter is Nothing, so members that read it must not run again. A failure
     ''' while detaching the child panel is logged and not rethrown.
     ''' </summary>
-    Private Sub DetachNode() Implements com.sap.bi.et.wad.WADServices.IWADParameterUC.DetachNode
+    Private Sub DetachNode() Implements IWADParameterUC.DetachNode
         mPSParameter = Nothing
         Try
             pnlPropPanel.DetachNode()

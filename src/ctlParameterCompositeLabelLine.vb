@@ -60,13 +60,13 @@ Partial Friend Class ctlParameterCompositeLabelLine
     End Sub
 
     ' Alarms
-    Friend Event PostUpdate As IWADParameterUC.PostUpdateEventHandler
-    Friend Event PriorUpdate As IWADParameterUC.PriorUpdateEventHandler
-    Friend Event DisplayParameterExplanation As IWADParameterUC.DisplayParameterExplanationEventHandler
+    Friend Event PostUpdate As IWADParameterUC.PostUpdateEventHandler Implements IWADParameterUC.PostUpdate
+    Friend Event PriorUpdate As IWADParameterUC.PriorUpdateEventHandler Implements IWADParameterUC.PriorUpdate
+    Friend Event DisplayParameterExplanation As IWADParameterUC.DisplayParameterExplanationEventHandler Implements IWADParameterUC.DisplayParameterExplanation
 
     '' Adapter Control 
     Private mAttributeVal As IWADParameterUC
-    Friend Event UCSizeChanged As IWADParameterUC.UCSizeChangedEventHandler
+    Friend Event UCSizeChanged As IWADParameterUC.UCSizeChangedEventHandler Implements IWADParameterUC.UCSizeChanged
 
     '' Render Reference Parameter 
     Private mPSParameter As WADcParameterInstance
@@ -117,7 +117,7 @@ Partial Friend Class ctlParameterCompositeLabelLine
 
 #Region "Public Properties and Methods - Interface IWADParameterUC "
 
-    Friend ReadOnly Property UC() As Control
+    Friend ReadOnly Property UC() As Control Implements IWADParameterUC.UC
         Get
             Return Me
         End Get
