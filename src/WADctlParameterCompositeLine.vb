@@ -204,7 +204,7 @@ Partial Class WADctlParameterCompositeLine
         ' When there are more visible children than the compact limit, no editors are created.
         ' Only the one-line summary and the more button are shown.
         If mColumns > PSParameterSet.cCompositeMaxColsCompact Then
-            SetNodeAlternative(iel, mCount, texts)
+            SetNodeAlternative(iNode, mCount, texts)
             Exit Sub
         End If
 
@@ -272,12 +272,12 @@ Partial Class WADctlParameterCompositeLine
 
     ''' <summary>
     ''' Only PriorUpdate is forwarded from the dialog. The handler is removed and the dialog is
-    ''' detached and disposed after the modal call returns. Me.Tag must hold a
-    ''' WADcParameterInstance, or the cast throws.
+    ''' detached and disposed after the modal call returns. The dialog shows the composite kept by
+    ''' SetNodeAlternative.
     ''' </summary>
     Private Sub btnMore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMore.Click
         Dim dlgParam As New WADdlgParameterPopup()
-        dlgParam.SetNode(CType(Me.Tag, WADcParameterInstance), False)
+        dlgParam.SetNode(mPSParameter, False)
         AddHandler CType(dlgParam, IWADParameterUC).PriorUpdate, AddressOf EchoPriorUpdate
         WADDialogStarter.ShowDialog(dlgParam, Nothing, Nothing, Nothing)
         RemoveHandler CType(dlgParam, IWADParameterUC).PriorUpdate, AddressOf EchoPriorUpdate

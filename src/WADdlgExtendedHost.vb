@@ -237,7 +237,7 @@ Public Class WADdlgExtendedHost
                 ' Above the compact limit, no child controls are created; only the one-line
                 ' summary with a tooltip is shown.
                 If mColumns > PSParameterSet.cCompositeMaxColsCompact Then
-                    SetNodeAlternative(ict, Me.mCount, sAllTexts)
+                    SetNodeAlternative(iNode, Me.mCount, sAllTexts)
                     Return
                 End If
                 ' The count is reset because the second pass reuses it as the running column
