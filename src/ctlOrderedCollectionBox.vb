@@ -681,7 +681,7 @@ Partial Public Class ctlOrderedCollectionBox
 
         AdjustButtonVisibility()
 
-        txtLabel.Text = mPSParameter.LabelDescription & " (" & mCount & ")"
+        txtLabel.Text = mPSParameter.LabelText & " (" & mCount & ")"
         SetLabelFont()
     End Sub
 
