@@ -1,4 +1,4 @@
-' Stand-in for the host program (the Web Application Designer): its input controls
+' Stand-in for the host program (the designer): its input controls
 ' (namespaces com.sap.bi.et.common.BExControls and ...BExControls.BExBCTwoColumnDD) - a text
 ' box that filters typed characters by a restriction mode, a read-only text box, and a
 ' dropdown of key/text entries with a per-parameter history.

@@ -1,4 +1,4 @@
-' Stand-in for the host program (the Web Application Designer): its common services
+' Stand-in for the host program (the designer): its common services
 ' (namespaces com.sap.bi.et.common, com.sap.bi.et.common.appl, com.sap.bi.et.common.BExSB) -
 ' GUIDs, registry-kept settings, helpers, the log (standard error), message boxes and the
 ' busy state with its cursor.

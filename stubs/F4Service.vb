@@ -1,4 +1,4 @@
-' Stand-in for the host program (the Web Application Designer): its value-help (F4) services
+' Stand-in for the host program (the designer): its value-help (F4) services
 ' (namespace com.sap.bi.et.common.F4Service). The one service it knows, "F4:PARAM", shows the
 ' values of a parameter's value help in a small modal list and writes the chosen one into the
 ' parameter.

@@ -1,4 +1,4 @@
-' Stand-in for the host program (the Web Application Designer): its backend services
+' Stand-in for the host program (the designer): its backend services
 ' (namespace com.sap.bi.et.wad.WADBackend). The designer would open its online help; the
 ' stand-in writes the topic and kind it was asked for to the log (standard error).
 

@@ -1,4 +1,4 @@
-' Stand-in for the host program (the Web Application Designer): its own window classes
+' Stand-in for the host program (the designer): its own window classes
 ' (namespace com.sap.bi.et.wad.ui.Forms), here the plain WinForms classes.
 
 Imports System.Windows.Forms

@@ -1,4 +1,4 @@
-' Stand-in for the host program (the Web Application Designer): its constants and settings
+' Stand-in for the host program (the designer): its constants and settings
 ' (namespace com.sap.bi.et.wad.wadconst) - application settings and their toggles, fonts,
 ' fixed texts, keyboard shortcuts, the dialog starter and the text catalogue.
 
