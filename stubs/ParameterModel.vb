@@ -410,9 +410,10 @@ Namespace com.sap.bi.et.wad.WADServices
             End Set
         End Property
 
+        ''' <summary>Every parameter carries a value (an absent one is %NV%); the item does not.</summary>
         Public ReadOnly Property hasValue() As Boolean
             Get
-                Return HasAttribute("value")
+                Return IsParam(Me)
             End Get
         End Property
 
