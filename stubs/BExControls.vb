@@ -105,6 +105,19 @@ Namespace com.sap.bi.et.common.BExControls
             MyBase.OnKeyPress(e)
         End Sub
 
+        ''' <summary>
+        ''' Mono's X11 driver sends no KeyPress for Ctrl+Space (Windows sends a space), so on Mono
+        ''' the box raises that KeyPress itself.
+        ''' </summary>
+        Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+            MyBase.OnKeyDown(e)
+            If sOnMono AndAlso Not e.Handled AndAlso e.KeyCode = Keys.Space AndAlso e.Modifiers = Keys.Control Then
+                OnKeyPress(New KeyPressEventArgs(" "c))
+            End If
+        End Sub
+
+        Private Shared ReadOnly sOnMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+
         Private Function IsAllowed(ByVal c As Char) As Boolean
             Select Case mRestrictionMode
                 Case IBExBCRestriction.BExBCRestrictionMode.NumEntry
