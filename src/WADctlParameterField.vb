@@ -235,7 +235,7 @@ Public Class WADctlParameterField
     End Sub
 
 
-    Private Sub ctlText_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles ctlText.GotFocus
+    Private Sub ctlText_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles ctlText.GotFocus, ctlColField.Enter
         ' Each inner control raises the explanation request on focus, so the host shows this
         ' parameter's help whichever control the user enters.
         RaiseEvent DisplayParameterExplanation(Me, New IParameterExplanationEventArgs(mPSParameter))

@@ -338,7 +338,7 @@ Public Class WADctlParameterLine
         WADfieldctlServices.DispatchKey(Me, e)
     End Sub
 
-    Private Sub ctlText_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ctlText.GotFocus
+    Private Sub ctlText_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ctlText.GotFocus, ctlColField.Enter
         ' Focus on any editor of the row asks the host to show this parameter's help text.
         RaiseEvent DisplayParameterExplanation(Me, New IParameterExplanationEventArgs(mPSParameter))
     End Sub
