@@ -16,7 +16,7 @@ Partial Public Class CtlCollectionLine
     Friend Sub New(ByVal iNr As String, ByVal iSampleLine As EnumLineType)
         MyBase.new()
         InitializeComponent()
-        Me.pnlSelectionBtn.Text = iNr
+        Me.pnlSelectionBtn.Text = CStr(IIf(iSampleLine = EnumLineType.UnNumbered, "(" & iNr & ")", iNr))
         Me.mInitializing = False
         If iSampleLine = EnumLineType.Label Then
             Me.pnlSelectionBtn.Image = Nothing
