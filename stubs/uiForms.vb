@@ -5,8 +5,14 @@ Imports System.Windows.Forms
 
 Namespace com.sap.bi.et.wad.ui.Forms
 
+    ''' <summary>Laid out as designed: no scaling by the font's size (which on Mono would
+    ''' stretch the controls a dialog holds when it loads).</summary>
     Public Class Form
         Inherits System.Windows.Forms.Form
+
+        Public Sub New()
+            AutoScaleMode = AutoScaleMode.None
+        End Sub
     End Class
 
     Public Class Panel
