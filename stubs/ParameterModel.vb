@@ -24,6 +24,8 @@
 '                when combined (e.g. "sscCompTemplate, sscCompTemplateUnresolved"). Without it:
 '                sscCtlCompositeVerticalBox when the param has bi:param children, otherwise
 '                sscCtlParameterLine. An unknown name gives 0 (the grid's "Unknown category").
+'                sscCtlDisplayCompositeSubDialogLine at the top level (the root of its popup)
+'                is shown as sscCtlCompositeVerticalBox.
 '   label        LabelText (absent = Nothing; the technical-name mode shows name instead)
 '   description  LabelDescription (absent = Nothing)
 '   explanation  ParameterExplanation (absent: description, then "")
@@ -392,8 +394,14 @@ Namespace com.sap.bi.et.wad.WADServices
             End Get
         End Property
 
+        ''' <summary>The category the data names; a sub-dialog line at the top level (the root of
+        ''' the popup that edits it) is shown as its group, with its children.</summary>
         Public Function ClassifyAttributeDisplay(ByVal iAsField As Boolean, ByVal iTopLevel As Boolean) As WADcMDParam.EnumAttributeDisplayCategory
-            Return Category()
+            Dim lCat As WADcMDParam.EnumAttributeDisplayCategory = Category()
+            If iTopLevel AndAlso lCat = WADcMDParam.EnumAttributeDisplayCategory.sscCtlDisplayCompositeSubDialogLine Then
+                Return WADcMDParam.EnumAttributeDisplayCategory.sscCtlCompositeVerticalBox
+            End If
+            Return lCat
         End Function
 #End Region
 
