@@ -260,9 +260,9 @@ Public Class WADdlgExtendedHost
         'just arrange them
         Dim uc As Control
         ' Only IWADParameterUC children are counted, so btnMore and ctlLabel do not shift the
-        ' column positions. Order follows the Controls collection, and only Left and Width are
-        ' changed.
-        Dim i As Integer = 0
+        ' column positions. Each column is added at index 0, so the index counts down from the
+        ' last column to keep the children in their order. Only Left and Width are changed.
+        Dim i As Integer = Me.mColumns - 1
         For Each uc In Me.Controls
             If TypeOf uc Is IWADParameterUC Then
                 Dim ucc As IWADParameterUC = DirectCast(uc, IWADParameterUC)
@@ -272,7 +272,7 @@ Public Class WADdlgExtendedHost
 
                 ucc.UC.Left = iX
                 ucc.UC.Width = iWidth
-                i += 1
+                i -= 1
             End If
 
 

@@ -171,6 +171,9 @@ Public Class CompositeTests
               cols As New WADdlgExtendedHost(host.Param("SIZE"), 0, 0, 300, 16),
               summary As New WADdlgExtendedHost(host.Param("MARGINS"), 0, 0, 300, 16)
             Assert.Equal({0, 150}, Columns(cols).Select(Function(c) c.Left))
+            cols.Width = 400
+            Assert.Equal({0, 200}, Columns(cols).Select(Function(c) c.Left))
+            Assert.Same(host.Param("H"), TestHost.All(Of WADctlQSTextBox)(Columns(cols)(0)).Single().Tag)
             Assert.Empty(Columns(summary))
             Assert.StartsWith("Margins (5) T=%NV% (Tx);", summary.ctlLabel.Text)
         End Using
