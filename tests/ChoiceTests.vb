@@ -3,8 +3,6 @@ Imports com.sap.bi.et.wad.prop3
 
 Public Class ChoiceTests
 
-    Private Shared ReadOnly Sample As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.xml")
-
     ''' <summary>The choice group whose heading line edits the named parameter.</summary>
     Private Shared Function ChoiceOf(ByVal iHost As TestHost, ByVal iName As String) As ctlChoiceVertical
         Dim lParam = iHost.Param(iName)
@@ -18,7 +16,7 @@ Public Class ChoiceTests
     <Fact>
     Public Sub ChosenOptionRebuildsChildrenAndGridResizes()
         BExRegistryServices.RegistrySetBool("WAD\Expansion", "ACTION", True)
-        Using host As New TestHost(Sample)
+        Using host As New TestHost(TestHost.SamplePath)
             Dim choice = ChoiceOf(host, "ACTION")
             Assert.Equal({"URL", "New window"}, ChildLabels(choice))
             Dim lHeight = choice.Height, lGrid = host.Table.DefaultHeightForAllChildren
@@ -36,7 +34,7 @@ Public Class ChoiceTests
 
     <Fact>
     Public Sub BooleanChoiceEnablesExpansionOnlyWhenOn()
-        Using host As New TestHost(Sample)
+        Using host As New TestHost(TestHost.SamplePath)
             Dim choice = ChoiceOf(host, "TOOLTIP")
             Dim check = host.Find(Of WADctlQSCheckBox)("TOOLTIP")
             Dim click = Sub() GetType(WADctlQSCheckBox).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(check, {EventArgs.Empty})

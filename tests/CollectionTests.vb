@@ -4,8 +4,6 @@ Imports com.sap.bi.et.wad.WADServices
 
 Public Class CollectionTests
 
-    Private Shared ReadOnly SamplePath As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.xml")
-
     Private Shared Function Box(ByVal iHost As TestHost, ByVal iLabel As String) As ctlOrderedCollectionBox
         Return TestHost.All(Of ctlOrderedCollectionBox)(iHost.Table).First(Function(b) b.txtLabel.Text.StartsWith(iLabel))
     End Function
@@ -39,7 +37,7 @@ Public Class CollectionTests
     Public Sub SampleCollectionsNumberRowsAndTurnTheSampleRowIntoARow()
         BExRegistryServices.RegistrySetBool("WAD\Expansion", "COLUMNS", True)
         BExRegistryServices.RegistrySetBool("WAD\Expansion", "FILTERS", True)
-        Using host As New TestHost(SamplePath)
+        Using host As New TestHost(TestHost.SamplePath)
             Dim cols = Box(host, "Columns"), fil = Box(host, "Filters")
             Assert.Equal(CtlCollectionLine.EnumLineType.Label, Lines(cols)(0).fSampleLine)
             Assert.Equal({"REGION", "REVENUE"}, Aligned(host, cols))
@@ -58,7 +56,7 @@ Public Class CollectionTests
     <Fact>
     Public Sub RowOperationsKeepGridAndModelInOneOrder()
         BExRegistryServices.RegistrySetBool("WAD\Expansion", "COLUMNS", True)
-        Using host As New TestHost(SamplePath)
+        Using host As New TestHost(TestHost.SamplePath)
             Dim cols = Box(host, "Columns")
             Dim lRows = Lines(cols)
             Head(lRows(2)).PerformClick()

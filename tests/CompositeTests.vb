@@ -13,39 +13,9 @@ Public Class CompositeTests
             From n In {"T", "R", "B", "L", "S"} Select "<bi:param name='" & n & "' type='String' label='" & n & "x'" & If(n = iHidden, " hidden='X'", "") & "/>") & "</bi:param>"
     End Function
 
-    ''' <summary>Runs iAction on the first shown form iWhich picks (modal dialogs block).</summary>
-    Private Shared Sub WhenShown(ByVal iWhich As Func(Of Form, Boolean), ByVal iAction As Action(Of Form))
-        Dim lTimer As New Timer() With {.Interval = 50}
-        AddHandler lTimer.Tick, Sub()
-                                    Dim lForm As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso iWhich(f))
-                                    If lForm Is Nothing Then Return
-                                    lTimer.Dispose()
-                                    iAction(lForm)
-                                End Sub
-        lTimer.Start()
-    End Sub
-
     Private Shared Function IsPopup(ByVal iForm As Form) As Boolean
         Return TypeOf iForm Is WADdlgParameterPopup
     End Function
-
-    ''' <summary>Closes and counts message boxes, so a stray one fails a test, not blocks it.</summary>
-    Private Class MessageCloser
-        Implements IDisposable
-        Friend Count As Integer
-        Private ReadOnly mTimer As New Timer() With {.Interval = 50}
-        Friend Sub New()
-            AddHandler mTimer.Tick, Sub()
-                                        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().Name = "MessageBoxForm").ToList()
-                                            Count += 1 : f.Close()
-                                        Next
-                                    End Sub
-            mTimer.Start()
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            mTimer.Dispose()
-        End Sub
-    End Class
 
     ''' <summary>Types into the text box of the parameter, as a user would.</summary>
     Private Shared Sub TypeInto(ByVal iRoot As Control, ByVal iParam As Object, ByVal iText As String)
@@ -78,13 +48,13 @@ Public Class CompositeTests
 
     <Fact>
     Public Sub ManyChildrenShowOneSummaryLineWhoseButtonEditsTheCompositeInThePopup()
-        Using host As New TestHost(TestHost.Wrap(Five())), closer As New MessageCloser()
+        Using host As New TestHost(TestHost.Wrap(Five())), closer As New TestHost.MessageCloser()
             Dim line = TestHost.All(Of WADctlParameterCompositeLine)(host.Table).Single()
             Assert.Empty(Columns(line))
             Assert.StartsWith("Margins (5) T=%NV% (Tx);R=%NV% (Rx);", line.ctlLabel.Text)
             Dim senders As New List(Of Object), labels As String() = Nothing
             AddHandler line.PriorUpdate, Sub(s, a) senders.Add(s)
-            WhenShown(AddressOf IsPopup, Sub(f)
+            TestHost.WhenShown(AddressOf IsPopup, Sub(f)
                                              Dim pop = DirectCast(f, WADdlgParameterPopup)
                                              labels = TestHost.All(Of WADctlParameterLine)(pop.ctlPropTable).OrderBy(Function(l) l.Top).Select(Function(l) l.ctlLabel.Text).ToArray()
                                              TypeInto(pop, host.Param("R"), "15")
@@ -128,13 +98,13 @@ Public Class CompositeTests
     Public Sub SubDialogLineShowsTheValueReadOnlyAndItsPopupEditsTheChildren()
         BExRegistryServices.RegistrySetBool("WAD\Expansion", "CT_OUTER", True)
         Using host As New TestHost(TestHost.Wrap("<bi:param name='L' group='CT_OUTER' label='Layout'><bi:param name='BORDER' label='Border' value='1px solid' " &
-                                                 "category='sscCtlDisplayCompositeSubDialogLine'><bi:param name='BW' type='String' label='Border width'/></bi:param></bi:param>")), closer As New MessageCloser()
+                                                 "category='sscCtlDisplayCompositeSubDialogLine'><bi:param name='BW' type='String' label='Border width'/></bi:param></bi:param>")), closer As New TestHost.MessageCloser()
             Dim line = TestHost.All(Of CtlCompCollSubDialogLine)(host.Table).Single()
             Assert.Equal("1px solid", line.ctlText.Text)
             Assert.False(line.ctlText.Enabled)
             Dim senders As New List(Of Object), inView As Boolean
             AddHandler line.PriorUpdate, Sub(s, a) senders.Add(s)
-            WhenShown(AddressOf IsPopup, Sub(f)
+            TestHost.WhenShown(AddressOf IsPopup, Sub(f)
                                              Dim box = TestHost.All(Of WADctlQSTextBox)(f).First(Function(t) t.Tag Is host.Param("BW"))
                                              inView = f.ClientRectangle.Contains(f.RectangleToClient(box.RectangleToScreen(box.ClientRectangle)))
                                              TypeInto(f, host.Param("BW"), "3")
@@ -150,9 +120,9 @@ Public Class CompositeTests
 
     <Fact>
     Public Sub PopupClosesOnOkWhileAnyOtherCloseWarnsAndKeepsItOpen()
-        Using host As New TestHost(TestHost.Wrap(Five())), closer As New MessageCloser()
+        Using host As New TestHost(TestHost.Wrap(Five())), closer As New TestHost.MessageCloser()
             Dim keptOpen As Boolean, pop As WADdlgParameterPopup = Nothing
-            WhenShown(AddressOf IsPopup, Sub(f)
+            TestHost.WhenShown(AddressOf IsPopup, Sub(f)
                                              pop = DirectCast(f, WADdlgParameterPopup)
                                              pop.Close()
                                              keptOpen = pop.Visible AndAlso closer.Count = 1

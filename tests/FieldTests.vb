@@ -9,7 +9,7 @@ Public Class FieldTests
 
     Private Shared Function Sample() As TestHost
         com.sap.bi.et.common.BExRegistryServices.RegistrySetBool("WAD\Expansion", "GENERAL", True)
-        Return New TestHost(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.xml"))
+        Return New TestHost(TestHost.SamplePath)
     End Function
 
     ''' <summary>Calls a protected On... method, as the control's window would.</summary>
@@ -23,18 +23,6 @@ Public Class FieldTests
         End While
         Return DirectCast(iCtl, WADctlParameterLine)
     End Function
-
-    ''' <summary>Runs iAction on the next modal form that opens (a dialog blocks until closed).</summary>
-    Private Shared Sub OnDialog(ByVal iHost As TestHost, ByVal iAction As Action(Of Form))
-        Dim lHandler As EventHandler = Nothing
-        lHandler = Sub()
-                       Dim lForm As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot iHost.Window AndAlso f.Visible)
-                       If lForm Is Nothing Then Return
-                       RemoveHandler Application.Idle, lHandler
-                       iAction(lForm)
-                   End Sub
-        AddHandler Application.Idle, lHandler
-    End Sub
 
     Private Shared Function Keyed(ByVal iBox As TextBox, ByVal iChar As Char) As Boolean
         Dim lArgs As New KeyPressEventArgs(iChar)
@@ -152,7 +140,7 @@ Public Class FieldTests
     Public Sub ColourButtonWritesTheDialogsColour()
         Using host = Sample()
             Dim field = TestHost.All(Of CtlColorField)(host.Table).Single()
-            OnDialog(host, Sub(f)
+            TestHost.WhenShown(Function(f) f IsNot host.Window, Sub(f)
                                PSParameterSet.cColorDialog1.Color = Color.FromArgb(0, 128, 64)
                                TestHost.All(Of Button)(f).First(Function(b) b.Text = "OK").PerformClick()
                            End Sub)
@@ -165,7 +153,7 @@ Public Class FieldTests
     Public Sub ValueHelpButtonWritesTheChosenValue()
         Using host = Sample()
             Dim box = host.Find(Of WADctlQSTextBox)("TARGET_DATA_PROVIDER_REF")
-            OnDialog(host, Sub(f)
+            TestHost.WhenShown(Function(f) f IsNot host.Window, Sub(f)
                                Dim list = TestHost.All(Of ListBox)(f).Single()
                                list.SelectedIndex = list.FindString("DP_2")
                                f.AcceptButton.PerformClick()

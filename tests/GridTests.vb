@@ -15,7 +15,7 @@ Public Class GridTests
 
     <Fact>
     Public Sub ShippedSampleBuildsEveryRowCategory()
-        Using host As New TestHost(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.xml"))
+        Using host As New TestHost(TestHost.SamplePath)
             Dim t = host.Table
             Assert.Equal(4, TestHost.All(Of WADctlParameterCompositeVerticalBox)(t).Count)
             Assert.NotEmpty(TestHost.All(Of WADctlParameterLine)(t))
@@ -36,18 +36,14 @@ Public Class GridTests
     Public Sub XmlNodeFillShowsTheNoticeAndLeavesOutHiddenAndUnresolvedUnlessUnhidden()
         Using host As New TestHost(TestHost.Wrap("<bi:param name='A' label='A'/><bi:param name='H' label='H' hidden='X'/>" &
             "<bi:param name='T' label='T' category='sscCompTemplate, sscCompTemplateUnresolved'/>"), False)
-            Dim t = host.Table, notice As New List(Of Boolean), boxes As New List(Of Form)
+            Dim t = host.Table, notice As New List(Of Boolean)
             AddHandler t.pnlInfo.VisibleChanged, Sub() notice.Add(t.pnlInfo.Visible)
-            Using closer As New Timer() With {.Interval = 200, .Enabled = True}
-                ' A template let through would show a message box: close it so the test fails instead of waiting.
-                AddHandler closer.Tick, Sub()
-                                            For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot host.Window).ToList()
-                                                boxes.Add(f) : f.Close()
-                                            Next
-                                        End Sub
+            ' A template let through would show a message box: close it so the test fails instead of waiting.
+            Using closer As New TestHost.MessageCloser()
                 t.SetParameterset(DirectCast(host.ParameterSet, Xml.XmlNode), t.Width, 0)
+                Application.DoEvents()
+                Assert.Equal(0, closer.Count)
             End Using
-            Assert.Empty(boxes)
             Assert.Equal({True, False}, notice)
             Assert.Equal({"A"}, RowLabels(t))
             Assert.Equal(1, t.pnlChildren.Controls.Count)
@@ -65,7 +61,7 @@ Public Class GridTests
 
     <Fact>
     Public Sub GroupFilterShowsOnlyTheGroupsItLetsThrough()
-        Using host As New TestHost(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.xml"), False)
+        Using host As New TestHost(TestHost.SamplePath, False)
             Dim groups = Function() TestHost.All(Of WADctlParameterCompositeVerticalBox)(host.Table).OrderBy(Function(b) b.Top).Select(Function(b) b.txtLabel.Text).ToArray()
             host.Table.SetGroupFilter({"LAYOUT", "DATA"}, {"DATA"})
             host.Fill()

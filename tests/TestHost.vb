@@ -11,6 +11,8 @@ Friend Class TestHost
     Friend ReadOnly Window As New Form() With {.Width = 520, .Height = 760, .ShowInTaskbar = False}
     Friend ReadOnly Table As New WADctlPropertiesTable() With {.Dock = DockStyle.Fill}
     Friend ReadOnly ParameterSet As New WADcParameterSet()
+    ''' <summary>The sample the example ships, copied beside the tests.</summary>
+    Friend Shared ReadOnly SamplePath As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.xml")
 
     ''' <summary>Wraps bi:param elements in a parameter set with one item.</summary>
     Friend Shared Function Wrap(ByVal iParams As String) As String
@@ -50,6 +52,36 @@ Friend Class TestHost
         Dim lParam As WADcParameterInstance = Param(iName)
         Return All(Of T)(Window).First(Function(c) c.Tag Is lParam)
     End Function
+
+    ''' <summary>Runs iAction on the first shown form iWhich picks (modal dialogs block).</summary>
+    Friend Shared Sub WhenShown(ByVal iWhich As Func(Of Form, Boolean), ByVal iAction As Action(Of Form))
+        Dim lTimer As New Timer() With {.Interval = 50}
+        AddHandler lTimer.Tick, Sub()
+                                    Dim lForm As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso iWhich(f))
+                                    If lForm Is Nothing Then Return
+                                    lTimer.Dispose()
+                                    iAction(lForm)
+                                End Sub
+        lTimer.Start()
+    End Sub
+
+    ''' <summary>Closes and counts message boxes, so a stray one fails a test, not blocks it.</summary>
+    Friend Class MessageCloser
+        Implements IDisposable
+        Friend Count As Integer
+        Private ReadOnly mTimer As New Timer() With {.Interval = 50}
+        Friend Sub New()
+            AddHandler mTimer.Tick, Sub()
+                                        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().Name = "MessageBoxForm").ToList()
+                                            Count += 1 : f.Close()
+                                        Next
+                                    End Sub
+            mTimer.Start()
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+            mTimer.Dispose()
+        End Sub
+    End Class
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Window.Dispose()
