@@ -191,12 +191,13 @@ Public Class WADctlParameterCompositeVerticalBox
         ' Expanded height is the children plus the 16 px header plus the gap below the group. For
         ' example, 48 px of children gives 48 + 16 + 2 = 66, which is also the starting value.
         mExpandedHeight = mYP + 16 + cExtraSpaceAfterGroup
-        MyBase.Height = mExpandedHeight
+        ' A collapsed box keeps its heading height; the expand button restores mExpandedHeight.
+        If CStr(btnExpand.Tag) <> "+" Then MyBase.Height = mExpandedHeight
         pnlPanelContent.Height = mYP + cExtraSpaceAfterGroup
         CType(pnlChildren, Control).Height = mYP
-        ' The bracket spans only the children: the total height minus the header and the gap,
+        ' The bracket spans only the children: the expanded height minus the header and the gap,
         ' which equals mYP.
-        pnlWADODKL.Height = MyBase.Height - 16 - cExtraSpaceAfterGroup
+        pnlWADODKL.Height = mExpandedHeight - 16 - cExtraSpaceAfterGroup
         BackColor = WADPropertyGridColors.cBGColorLabel
         pnlChildren.BackColor = WADPropertyGridColors.cBGColorCompositePanel
 
@@ -300,6 +301,7 @@ Public Class WADctlParameterCompositeVerticalBox
         ' from the controls that remain.
         lNode.ParentNode.RemoveChild(lNode)
         pnlPanelContent.Controls.Remove(CType(Sender, Control))
+        CType(Sender, Control).Dispose()
         RecalcHeight(True)
     End Sub
 
@@ -433,7 +435,7 @@ Public Class WADctlParameterCompositeVerticalBox
 
     'Refresh. Esp for the Dropdowns 
     Friend Sub RefreshControl() Implements IWADParameterUC.RefreshControl
-        For Each lCont As Control In Controls
+        For Each lCont As Control In pnlPanelContent.Controls
             If TypeOf lCont Is IWADParameterUC Then
                 CType(lCont, IWADParameterUC).RefreshControl()
             End If

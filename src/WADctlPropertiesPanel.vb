@@ -77,7 +77,8 @@ Public Class WADctlPropertiesPanel 'A Panel where we will add the  propertie-Tab
 
     Public Sub SetParameterset(ByVal iXMLNode As wadservices.WADcParameterInstance, ByVal iLevel As Integer, Optional ByVal isRoot As Boolean = False)
         Try
-            ' Both suspends are matched by the ResumeLayout calls in SetSizeOfTheChildren.
+            ' Both suspends are matched by the ResumeLayout calls in SetSizeOfTheChildren, which the
+            ' early exits call too, or by those in the Catch.
             Me.SuspendLayout()
             Me.pnlChildren.SuspendLayout()
             ClearScreen()
@@ -87,7 +88,7 @@ Public Class WADctlPropertiesPanel 'A Panel where we will add the  propertie-Tab
             mActualParameterinstance = iXMLNode
 
             '----------------
-            If iXMLNode Is Nothing Then Exit Sub
+            If iXMLNode Is Nothing Then SetSizeOfTheChildren() : Exit Sub
 
             'VIEW:
             Dim lParent As Control
@@ -109,8 +110,8 @@ Public Class WADctlPropertiesPanel 'A Panel where we will add the  propertie-Tab
                 AddHandler lRootUC.PostUpdate, AddressOf Me.EchoPostUpdate
             Else
                 lParameterInstanceList = iXMLNode.VisibleChildParams
-                ' A null list leaves the panel empty but still cleared.
-                If lParameterInstanceList Is Nothing Then Exit Sub
+                ' A null list leaves the panel empty but still cleared and sized.
+                If lParameterInstanceList Is Nothing Then SetSizeOfTheChildren() : Exit Sub
                 For Each lEntity In lParameterInstanceList
                     lParent = Me.pnlChildren
                     Dim lChildUC As IWADParameterUC = WADctlPropertiesTable.AddControl(lParent, mXP, mYP, lWidth, mFirstColWidthRec, lEntity, iLevel, False, False, False)
@@ -128,6 +129,7 @@ Public Class WADctlPropertiesPanel 'A Panel where we will add the  propertie-Tab
 
         Catch ex As Exception
             Common.appl.Log.Trace.Exception(ex, "Filling Properties Panel")
+            Me.pnlChildren.ResumeLayout() : Me.ResumeLayout()
         End Try
 
     End Sub
@@ -283,7 +285,7 @@ Public Class WADctlPropertiesPanel 'A Panel where we will add the  propertie-Tab
     Friend Overloads Sub RefreshControl()
 
         Dim ctlIWADParameterUC As Control
-        For Each ctlIWADParameterUC In Me.Controls
+        For Each ctlIWADParameterUC In Me.pnlChildren.Controls
             If TypeOf ctlIWADParameterUC Is wad.prop3.IWADParameterUC Then
                 DirectCast(ctlIWADParameterUC, wad.prop3.IWADParameterUC).RefreshControl()
             End If

@@ -266,14 +266,14 @@ Public Class WADctlPropertiesTable
         If Not Me.lRenderGrid Then Exit Sub
         ' Alle Kinder unter den Vater hängen
         Try
-            ' The layout suspended here is resumed inside SetSizeOfTheChildren, so the two must
-            ' stay paired.
+            ' The layout suspended here is resumed inside SetSizeOfTheChildren, or directly on an
+            ' early exit or an error, so the two must stay paired.
             WADctlPropertiesTable.ResetTabIndex()
             Me.SuspendLayout()
             pnlChildren.SuspendLayout()
             Me.ClearScreen()
             Dim newControl As IWADParameterUC
-            If iParameterRoot Is Nothing Then Exit Sub
+            If iParameterRoot Is Nothing Then pnlChildren.ResumeLayout() : Me.ResumeLayout() : Exit Sub
             Dim lParent As WADcParameterInstance
             ' Position and width are reset before every rebuild, so rows always start at the top
             ' with a width of 200.
@@ -297,6 +297,7 @@ Public Class WADctlPropertiesTable
             SetSizeOfTheChildren()
         Catch ex As Exception
             Log.Trace.Fail("Exception in Property Fill " & ex.Message, "")
+            pnlChildren.ResumeLayout() : Me.ResumeLayout()
         End Try
     End Sub
 
@@ -360,6 +361,7 @@ Public Class WADctlPropertiesTable
             Me.SuspendLayout()
             pnlChildren.SuspendLayout()
             Me.ClearScreen()
+            mXP = 0 : mYP = 0
             Dim newControl As IWADParameterUC
             Dim wadspaceNode As System.Xml.XmlNode
             Dim paramnodes As System.Xml.XmlNodeList
@@ -380,11 +382,13 @@ Public Class WADctlPropertiesTable
 
             End If
             If lcuparNode Is Nothing Then
+                pnlChildren.ResumeLayout() : Me.ResumeLayout()
                 Me.SetRefresh(False)
                 Exit Sub
             End If
             paramnodes = lcuparNode.SelectNodes("bi:param", PSParameterSet.cNSMGR)
             If paramnodes Is Nothing Then
+                pnlChildren.ResumeLayout() : Me.ResumeLayout()
                 Me.SetRefresh(False)
                 Exit Sub
             End If
@@ -410,7 +414,7 @@ Public Class WADctlPropertiesTable
 
         Catch ex As Exception
             Log.Trace.Fail("Exception in Property Fill " & ex.Message, "")
-
+            pnlChildren.ResumeLayout() : Me.ResumeLayout()
             Me.SetRefresh(False)
         End Try
     End Sub

@@ -53,9 +53,21 @@ Public Class GridTests
             Try
                 t.SetParameterset(DirectCast(host.ParameterSet, Xml.XmlNode), t.Width, 0)
                 Assert.Equal({"A", "H"}, RowLabels(t))
+                Assert.Equal(2 * 16 + 2, t.pnlChildren.Height)  ' a second fill starts at the top again
             Finally
                 com.sap.bi.et.wad.wadconst.PubSettings.AppSettings.UnhideHidden = False
             End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FillsThatFindNothingLeaveTheLayoutWorking()
+        Using host As New TestHost(TestHost.Wrap("<bi:param name='A' label='A'/>"), False)
+            Dim t = host.Table
+            t.SetRootParameter(Nothing, t.Width, 0)
+            t.SetParameterset(New Xml.XmlDocument().CreateElement("x"), t.Width, 0)
+            host.Fill()
+            Assert.Equal(t.pnlChildren.ClientSize.Width, TestHost.All(Of WADctlParameterLine)(t).Single().Width)
         End Using
     End Sub
 

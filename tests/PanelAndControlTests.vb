@@ -6,7 +6,8 @@ Public Class PanelAndControlTests
     Public Sub PanelShowsVisibleChildrenOrTheNodeAndReraisesTheirEvents()
         Using host As New TestHost(TestHost.Wrap("<bi:param name='G' label='Group' group='PANEL_TEST_GROUP'>" &
             "<bi:param name='A' type='String' label='A' explanation='About A'/><bi:param name='H' type='String' label='H' hidden='X'/>" &
-            "<bi:param name='C' type='Boolean' label='C'/></bi:param>"), False)
+            "<bi:param name='C' type='Boolean' label='C'/><bi:param name='S' label='S' category='sscCtlCompositeLabelLine'>" &
+            "<bi:param name='SW' type='String' label='SW' value='1'/><bi:param name='SU' type='String' label='SU'/></bi:param></bi:param>"), False)
             Dim panel As New WADctlPropertiesPanel() With {.Width = 400}
             host.Window.Controls.Add(panel)
             Dim raised As New List(Of String)
@@ -15,7 +16,10 @@ Public Class PanelAndControlTests
             AddHandler panel.DisplayParameterExplanation, Sub(s, a) raised.Add(a.mDescription)
             AddHandler panel.UCSizeChanged, Sub() raised.Add("size")
 
+            panel.SetParameterset(Nothing, 1, False)  ' clears, and leaves the layout working
             panel.SetParameterset(host.Param("G"), 1, False)
+            panel.Width = 300
+            Assert.Equal(300, panel.pnlChildren.Width)
             Assert.Equal({"A", "C"}, TestHost.All(Of WADctlParameterLine)(panel).OrderBy(Function(l) l.Top).Select(Function(l) l.ctlLabel.Text).ToArray())
             Dim check = host.Find(Of WADctlQSCheckBox)("C")
             GetType(WADctlQSCheckBox).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(check, {EventArgs.Empty})
@@ -27,6 +31,9 @@ Public Class PanelAndControlTests
             panel.SetParameterset(host.Param("G"), 0, True)
             Dim box = Assert.Single(TestHost.All(Of WADctlParameterCompositeVerticalBox)(panel))
             Assert.Equal(2, TestHost.All(Of WADctlParameterLine)(box).Count)
+            host.Param("SW").setValue("2", False)
+            panel.RefreshControl()  ' reaches the field through the group and its panel
+            Assert.Equal("2", DirectCast(host.Find(Of WADctlQSTextBox)("SW"), TextBox).Text)
             raised.Clear()
             box.btnExpand.PerformClick()
             Assert.Contains("size", raised)
