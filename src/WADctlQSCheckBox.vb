@@ -84,11 +84,11 @@ Public Class WADctlQSCheckBox
         Set(ByVal Value As CheckState)
             Select Case Value
                 Case CheckState.Checked
+                    oIndetermined = False
                     Checked = True
-                    oIndetermined = False
                 Case CheckState.Unchecked
-                    Checked = False
                     oIndetermined = False
+                    Checked = False
                 Case CheckState.Indeterminate
                     oIndetermined = True
             End Select
@@ -101,11 +101,11 @@ Public Class WADctlQSCheckBox
     ''' </summary>
     Friend Sub SetValue()
         If oIndetermined Then
+            MyBase.Checked = OrgChecked
             If ChangeBCFont Then
                 Me.BackColor = wadservices.WADPropertyGridColors.cBGColorNotSet
                 Me.Font = wadservices.WADPropertyGridColors.cFontNotSet
                 Me.ForeColor = wadservices.WADPropertyGridColors.cFGColorNotSet
-                MyBase.Checked = OrgChecked
             End If
 
             'or Base.Checked is true but should print not applicable

@@ -119,7 +119,7 @@ Public Class WADctlTSDDComboBox
     Protected Overrides Sub OnMouseEnter(ByVal e As System.EventArgs)
         If Not mLoading Then
             mLoading = True
-            MyBase.OnEnter(e)
+            MyBase.OnMouseEnter(e)
             If Not mInDropdown Then
                 mInDropdown = True
                 InitializeDTV()
@@ -132,9 +132,10 @@ Public Class WADctlTSDDComboBox
     ''' <summary>
     ''' Errors are logged and swallowed so a failed load never breaks the grid. If the failure
     ''' happens before the data source is set, mDTVInitialized stays False and the next enter
-    ''' retries.
+    ''' retries. mInitializing is put back, so later selections are still written.
     ''' </summary>
     Sub InitializeDTV()
+        Dim lInit As Boolean = mInitializing
         Try
             lblLoading.Visible = True
             InitializeDTV(CType(Me.Tag, WADcParameterInstance))
@@ -142,6 +143,7 @@ Public Class WADctlTSDDComboBox
             lblLoading.Visible = False
         Catch ex As Exception
             Log.Trace.Exception(ex, Nothing)
+            mInitializing = lInit
             lblLoading.Visible = False
         End Try
     End Sub

@@ -48,9 +48,14 @@ Public Class WADctlTSDDListBox
 
     Public Sub InitializeDTV()
         mActualizingRightNow = True
-        InitializeDTV(CType(Me.Tag, com.sap.bi.et.wad.WADServices.WADcParameterInstance))
-        mDTVInitialized = True
-        mActualizingRightNow = False
+        Dim oStored As Boolean = mInitializing
+        Try
+            InitializeDTV(CType(Me.Tag, com.sap.bi.et.wad.WADServices.WADcParameterInstance))
+            mDTVInitialized = True
+        Finally
+            mInitializing = oStored
+            mActualizingRightNow = False
+        End Try
     End Sub
 
     Public Sub InitializeDTV(ByVal iValue As com.sap.bi.et.wad.WADServices.WADcParameterInstance)

@@ -474,6 +474,8 @@ Partial Friend Class WADfieldctlServices
                         E.EbtnMoreFH.AccessibleName = WADR3Text.WADText("952", "Open custom dialog for parameter &1", E.mPSParameter.LabelText)
                         PSParameterSet.ctlTooltip.SetToolTip(CType(E.EctlText, Control), E.mPSParameter.ValueDescription(False))
                     Case WADServices.WADcMDParam.ENUMTypeName.TSSDD
+                        ' After the value help the existing combo box was already refreshed.
+                        If E.EctlTSDD IsNot Nothing Then Exit Sub
                         E.EctlTSDD = New WADctlTSDDComboBox(E.mPSParameter, E.EctlPanel)
 
                         AddHandler E.EctlTSDD.PriorUpdate, AddressOf E.EchoPriorUpdate2

@@ -135,12 +135,13 @@ Public Class WADctlQSTextBox
     End Sub
 
     Private Sub SetTheDefaultValue()
+        ' The flag is set after Text, whose setter clears it for an empty indetermined text.
         If oIndetermined Then
-            oIndetermined = True
             Text = oIndeterminedText
+            oIndetermined = True
         Else
-            oIndetermined = True
             Text = oIndeterminedText
+            oIndetermined = True
         End If
         ' The True flag is passed on to SetTextForced as the default-value marker.
         SetValue(True)

@@ -66,6 +66,10 @@ Public Class FieldTests
             Assert.Equal(C.cBGColorNotSet, box.BackColor) : Assert.Equal(C.cFontNotSet, box.Font)
             Assert.Equal(1, posts)
         End Using
+        Using host As New TestHost(TestHost.Wrap("<bi:param name='N' type='String' label='N' value='abc'/>"))
+            Raise(host.Find(Of WADctlQSTextBox)("N"), "OnDoubleClick", EventArgs.Empty)
+            Assert.True(host.Param("N").IsNotSet)  ' no default: still not set, not an empty value
+        End Using
     End Sub
 
     <Fact>
@@ -91,6 +95,8 @@ Public Class FieldTests
                 seen.Add(host.Param("VISIBLE").Value & "|" & box.Text)
             Next
             Assert.Equal({"|Off", "X|On", "%NV%|On (Default)"}, seen.ToArray())
+            box.CheckState = CheckState.Checked
+            Assert.Equal("On", box.Text)
         End Using
     End Sub
 
@@ -161,6 +167,15 @@ Public Class FieldTests
             LineOf(box).btnMoreFH.PerformClick()
             Assert.Equal("DP_2", host.Param("TARGET_DATA_PROVIDER_REF").Value)
             Assert.Equal("DP_2", DirectCast(box, TextBox).Text)
+            Dim dd = host.Find(Of WADctlTSDDComboBox)("CHART_TYPE")
+            TestHost.WhenShown(Function(f) f IsNot host.Window, Sub(f)
+                               Dim list = TestHost.All(Of ListBox)(f).Single()
+                               list.SelectedIndex = list.Items.Count - 1
+                               f.AcceptButton.PerformClick()
+                           End Sub)
+            LineOf(dd).btnMoreFH.PerformClick()
+            Assert.Same(dd, TestHost.All(Of WADctlTSDDComboBox)(LineOf(dd)).Single())
+            Assert.Equal(host.Param("CHART_TYPE").Value, dd.KeyText)
         End Using
     End Sub
 
