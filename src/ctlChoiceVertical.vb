@@ -73,10 +73,7 @@ Public Class ctlChoiceVertical
         btnExpand.Image = PropColors.cImgExpanded
         SetNode(iParam)
 
-        ' Added further instrumentation:
-        AddHandler Me.pnlPropPanel.PriorUpdate, AddressOf EchoPriorUpdate
-        AddHandler Me.pnlPropPanel.PostUpdate, AddressOf EchoPostUpdate
-        AddHandler Me.pnlPropPanel.UCSizeChanged, AddressOf Me.Handle_UCSizeChanged
+        ' The child panel's events reach the owner through the Handles clauses below.
 
         ' A stored False collapses the group by running the click handler once, and the default
         ' True leaves a new group expanded. iParam must not be Nothing, because SetNode then
@@ -176,9 +173,8 @@ Public Class ctlChoiceVertical
         SetChoiceLine()
         Me.Controls.Add(Me.mChoiceLine)
 
-        ' Added further instrumentation:
+        ' Added further instrumentation (PriorUpdate is echoed by mChoiceLine_PriorUpdate):
         AddHandler Me.mChoiceLine.UCSizeChanged, AddressOf Me.Handle_UCSizeChanged
-        AddHandler Me.mChoiceLine.PriorUpdate, AddressOf EchoPriorUpdate
         AddHandler Me.mChoiceLine.PostUpdate, AddressOf EchoPostUpdate
 
         If iNode.LabelDescription Is Nothing Then
@@ -190,8 +186,6 @@ Public Class ctlChoiceVertical
 
 
         SetNodeChildren(iNode)
-
-        AddHandler Me.pnlPropPanel.UCSizeChanged, AddressOf Me.Handle_UCSizeChanged
 
         MakeExpansionDescription()
     End Sub

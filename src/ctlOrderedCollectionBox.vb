@@ -519,6 +519,7 @@ Partial Public Class ctlOrderedCollectionBox
         ' changes.
         If Not PubSettings.AppSettings.CollectionsStableIndex Then
             pnlPanelContent.Controls.Remove(CType(Sender, System.Windows.Forms.Control))
+            CType(Sender, System.Windows.Forms.Control).Dispose()
             alignCollectionMembers()
             RecalcHeightRenumbering()
             RaiseEvent UCSizeChanged()
@@ -829,7 +830,7 @@ Partial Public Class ctlOrderedCollectionBox
 
     Friend Sub RefreshControl() Implements IWADParameterUC.RefreshControl
         'Steuerung an den nächsten Knoten weitergeben auf der nächsttieferen Ebene
-        For Each icnt As System.Windows.Forms.Control In Me.Controls
+        For Each icnt As System.Windows.Forms.Control In pnlPanelContent.Controls
             If TypeOf icnt Is IWADParameterUC Then
                 Call CType(icnt, IWADParameterUC).RefreshControl()
             End If
@@ -853,7 +854,7 @@ Partial Public Class ctlOrderedCollectionBox
         End Try
     End Sub
 
-    Private Sub btnExpand_GotFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExpand.GotFocus, btnExpand.GotFocus, btnMoveRowUp.GotFocus, btnMoveRowDown.GotFocus, btnDeleteRow.GotFocus
+    Private Sub btnExpand_GotFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExpand.GotFocus, btnNewRow.GotFocus, btnMoveRowUp.GotFocus, btnMoveRowDown.GotFocus, btnDeleteRow.GotFocus
         RaiseEvent DisplayParameterExplanation(e, New IParameterExplanationEventArgs(mPSParameter))
     End Sub
 

@@ -300,8 +300,9 @@ Partial Friend Class ctlParameterCompositeLabelLine
         If mColumns > PSParameterSet.cCompositeMaxColsCompact Then
             '
             fIsSubDialog = True
-            ' Too many columns for one line. No column controls are created, and fIsSubDialog
-            ' tells the caller to use a separate dialog.
+            ' Too many columns for one line. No column controls are created, only the summary
+            ' line, and fIsSubDialog tells the caller to use a separate dialog.
+            SetNodeAlternative(iNode, mCount, mText)
             Exit Sub
             '
         End If
@@ -382,10 +383,11 @@ Partial Friend Class ctlParameterCompositeLabelLine
         Dim mel As WADcParameterInstance
         Dim mCount As Int32 = 0
         For Each mel In iNewWPC.ChildParams
-            ' The n-th child value is paired with the n-th entry of Controls by index. Entries
-            ' that are not IWADParameterUC are skipped, and their value is not reassigned.
-            If TypeOf Me.Controls(mCount) Is IWADParameterUC Then
-                CType(Me.Controls(mCount), IWADParameterUC).setNodeAgain(mel)
+            ' Each column was added at index 0 ahead of ctlLabel and btnMore, so the n-th child is
+            ' paired with the n-th column counted back from Controls.Count - 3, as in
+            ' Control_resized. Entries that are not IWADParameterUC are skipped.
+            If TypeOf Me.Controls(Me.Controls.Count - 3 - mCount) Is IWADParameterUC Then
+                CType(Me.Controls(Me.Controls.Count - 3 - mCount), IWADParameterUC).setNodeAgain(mel)
             End If
             '
             mCount += 1

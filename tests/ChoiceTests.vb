@@ -19,13 +19,18 @@ Public Class ChoiceTests
         Using host As New TestHost(TestHost.SamplePath)
             Dim choice = ChoiceOf(host, "ACTION")
             Assert.Equal({"URL", "New window"}, ChildLabels(choice))
-            Dim lHeight = choice.Height, lGrid = host.Table.DefaultHeightForAllChildren
+            Dim lHeight = choice.Height, lGrid = host.Table.DefaultHeightForAllChildren, priors = 0
+            AddHandler choice.PriorUpdate, Sub(s, a) priors += 1
+            DirectCast(host.Find(Of WADctlQSTextBox)("URL"), TextBox).Text = "http://example.org/"
+            Assert.Equal(1, priors)
             Dim dd = host.Find(Of WADctlTSDDComboBox)("ACTION")
             dd.Focus()
             Application.DoEvents()
+            priors = 0
             dd.SelectedIndex = dd.FindStringExact("Run a command")
             Application.DoEvents()
             Assert.Equal("COMMAND", host.Param("ACTION").Value)
+            Assert.Equal(1, priors)
             Assert.Equal({"Command"}, ChildLabels(choice))
             Assert.Equal(lHeight - 16, choice.Height)
             Assert.Equal(lGrid - 16, host.Table.DefaultHeightForAllChildren)

@@ -41,12 +41,16 @@ Public Class CollectionTests
             Dim cols = Box(host, "Columns"), fil = Box(host, "Filters")
             Assert.Equal(CtlCollectionLine.EnumLineType.Label, Lines(cols)(0).fSampleLine)
             Assert.Equal({"REGION", "REVENUE"}, Aligned(host, cols))
+            Dim lField = DirectCast(DirectCast(host.Param("COLUMNS").ChildParams(1), WADcParameterInstance).FirstChild, WADcParameterInstance)
+            lField.setValue("AREA", False)
+            cols.RefreshControl()  ' the rows' editors show the model again
+            Assert.Equal("AREA", DirectCast(TestHost.All(Of WADctlQSTextBox)(cols).First(Function(t) t.Tag Is lField), TextBox).Text)
             Assert.Equal({"(1)", "*"}, Heads(fil))
             Assert.False(fil.btnMoveRowUp.Visible)
 
             Dim lSample = Lines(cols).Last()
             DirectCast(TestHost.All(Of WADctlQSTextBox)(lSample).First(Function(t) t.Tag.ParamName = "FIELD"), TextBox).Text = "COST"
-            Assert.Equal({"REGION", "REVENUE", "COST"}, Aligned(host, cols))
+            Assert.Equal({"AREA", "REVENUE", "COST"}, Aligned(host, cols))
             Assert.Equal(CtlCollectionLine.EnumLineType.Numbered, lSample.fSampleLine)
             Dim lTemplate = DirectCast(host.Param("COLUMNS").ChildParams(0), WADcParameterInstance)
             Assert.True(DirectCast(lTemplate.FirstChild, WADcParameterInstance).IsNotSet)

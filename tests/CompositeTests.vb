@@ -146,6 +146,9 @@ Public Class CompositeTests
             Assert.Same(host.Param("H"), TestHost.All(Of WADctlQSTextBox)(Columns(cols)(0)).Single().Tag)
             Assert.Empty(Columns(summary))
             Assert.StartsWith("Margins (5) T=%NV% (Tx);", summary.ctlLabel.Text)
+            Using header As New ctlParameterCompositeLabelLine(host.Param("MARGINS"), 0, 0, 300, 16)
+                Assert.StartsWith("Margins (5) T=%NV% (Tx);", header.ctlLabel.Text)
+            End Using
         End Using
     End Sub
 End Class
