@@ -382,7 +382,9 @@ Public Class WADODQuadButton
             e.Graphics.FillRectangle(Brushes.Silver, 1, 1, Me.Width - 2, Me.Height - 2)
         Else
             'no: Display default color
-            e.Graphics.FillRectangle(New SolidBrush(Me.BackColor), 1, 1, Me.Width - 2, Me.Height - 2)
+            Using tBack As New SolidBrush(Me.BackColor)
+                e.Graphics.FillRectangle(tBack, 1, 1, Me.Width - 2, Me.Height - 2)
+            End Using
         End If
 
         ' Umrandung
@@ -398,6 +400,7 @@ Public Class WADODQuadButton
 
         ' Row Height - 2 and column Width - 2 sit just inside the black frame at Height - 1 and
         ' Width - 1, giving the raised look together with the Color1 lines at row and column 1.
+        tPen.Dispose()
         tPen = New Pen(mColor2)
         e.Graphics.DrawLine(tPen, 0, Me.Height - 2, Me.Width - 2, Me.Height - 2)
         e.Graphics.DrawLine(tPen, Me.Width - 2, 1, Me.Width - 2, Me.Height - 2)
@@ -405,6 +408,7 @@ Public Class WADODQuadButton
         ' Either the HasFocus flag or real keyboard focus shows the dotted frame. It spans 2 to
         ' Width - 3, one pixel inside the dark line: for Width = 80 the frame ends at 77, the dark
         ' line is at 78 and the black border at 79.
+        tPen.Dispose()
         If mHasFocus Or Me.Focused Then
             tPen = New Pen(Color.Black, 1)
             tPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot
@@ -526,7 +530,9 @@ Public Class WADODQuadButton2
             e.Graphics.FillRectangle(Brushes.Silver, 1, 1, Me.Width - 2, Me.Height - 2)
         Else
             'no: Display default color
-            e.Graphics.FillRectangle(New SolidBrush(Me.BackColor), 1, 1, Me.Width - 2, Me.Height - 2)
+            Using tBack As New SolidBrush(Me.BackColor)
+                e.Graphics.FillRectangle(tBack, 1, 1, Me.Width - 2, Me.Height - 2)
+            End Using
         End If
 
         ' Umrandung
@@ -538,10 +544,12 @@ Public Class WADODQuadButton2
         e.Graphics.DrawLine(tPen, 1, 1, Me.Width - 2, 1)
         e.Graphics.DrawLine(tPen, 1, 1, 1, Me.Height - 2)
 
+        tPen.Dispose()
         tPen = New Pen(Color2)
         e.Graphics.DrawLine(tPen, 0, Me.Height - 2, Me.Width - 2, Me.Height - 2)
         e.Graphics.DrawLine(tPen, Me.Width - 2, 1, Me.Width - 2, Me.Height - 2)
 
+        tPen.Dispose()
         If mHasFocus Or Me.Focused Then
             tPen = New Pen(Color.Black, 1)
             tPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot
@@ -671,10 +679,12 @@ Public Class WADODQuadButtonBorderless
         e.Graphics.DrawLine(tPen, 0, 0, Me.Width - 1, 0)
         e.Graphics.DrawLine(tPen, 0, 0, 0, Me.Height - 1)
 
+        tPen.Dispose()
         tPen = New Pen(Color2)
         e.Graphics.DrawLine(tPen, 0, Me.Height - 1, Me.Width - 1, Me.Height - 1)
         e.Graphics.DrawLine(tPen, Me.Width - 1, 0, Me.Width - 1, Me.Height - 1)
 
+        tPen.Dispose()
         If mHasFocus Or Me.Focused Then
             tPen = New Pen(Color.Black, 1)
             tPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot
@@ -803,10 +813,12 @@ Public Class WADODQuadButtonBorderlessImage
         e.Graphics.DrawLine(tPen, 0, 0, Me.Width - 1, 0)
         e.Graphics.DrawLine(tPen, 0, 0, 0, Me.Height - 1)
 
+        tPen.Dispose()
         tPen = New Pen(Color2)
         e.Graphics.DrawLine(tPen, 0, Me.Height - 1, Me.Width - 1, Me.Height - 1)
         e.Graphics.DrawLine(tPen, Me.Width - 1, 0, Me.Width - 1, Me.Height - 1)
 
+        tPen.Dispose()
         If mHasFocus Or Me.Focused Then
             tPen = New Pen(Color.Black, 1)
             tPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot

@@ -112,12 +112,14 @@ Partial Public Class WADODQuadButtonIcon2
         e.Graphics.DrawLine(p, 1, 1, Width - 2, 1)
         e.Graphics.DrawLine(p, 1, 1, 1, Height - 2)
 
+        p.Dispose()
         p = New Pen(Color2)
         e.Graphics.DrawLine(p, 0, Height - 2, Width - 2, Height - 2)
         e.Graphics.DrawLine(p, Width - 2, 1, Width - 2, Height - 2)
 
         ' draw focus
 
+        p.Dispose()
         If mHasFocus Or MyBase.Focused Then
             p = New Pen(Color.Black, 1)
             p.DashStyle = Drawing2D.DashStyle.Dot
