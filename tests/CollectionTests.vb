@@ -54,6 +54,9 @@ Public Class CollectionTests
             Assert.Equal(CtlCollectionLine.EnumLineType.Numbered, lSample.fSampleLine)
             Dim lTemplate = DirectCast(host.Param("COLUMNS").ChildParams(0), WADcParameterInstance)
             Assert.True(DirectCast(lTemplate.FirstChild, WADcParameterInstance).IsNotSet)
+            ' The header's columns, left to right, are bound again to the new sample's children.
+            Dim lNodeOf = GetType(WADctlParameterLabel).GetField("mPSParameter", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            Assert.True(lTemplate.ChildParams.Cast(Of Object)().SequenceEqual(TestHost.All(Of WADctlParameterLabel)(TestHost.All(Of ctlParameterCompositeLabelLine)(cols).Single()).OrderBy(Function(c) c.Left).Select(Function(c) lNodeOf.GetValue(c))))
         End Using
     End Sub
 
