@@ -82,10 +82,9 @@ Friend Class PropColors
     ''' a 16x16 glyph.
     ''' </summary>
     Public Shared Sub ExchangeColor(ByVal iBitmap As Bitmap, ByVal iColorToReplace As Color, ByVal iNewColor As Color)
-        Dim lAbort As Boolean = False
         For lX As Integer = 0 To iBitmap.Width - 1
             For lY As Integer = 0 To iBitmap.Height - 1
-                If iBitmap.GetPixel(lX, lY).ToArgb = iColorToReplace.ToArgb Or lAbort Then
+                If iBitmap.GetPixel(lX, lY).ToArgb = iColorToReplace.ToArgb Then
                     iBitmap.SetPixel(lX, lY, iNewColor)
                 End If
             Next

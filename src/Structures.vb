@@ -109,7 +109,6 @@ Public Class WADODKlammer
         Select Case mDrawingType
             Case EnumDrawingType.Ellipse
                 Dim tfill As New SolidBrush(Color2)
-                Dim tKick As Integer = Me.Width \ 3
                 ' The bounding box is 2W by 2H starting at y = -H, which puts the ellipse center
                 ' on the top-right corner (W, 0). GDI+ measures angles clockwise from the x-axis,
                 ' so 90..180 is the lower-left quarter, exactly the part inside the control: a
@@ -129,14 +128,12 @@ Public Class WADODKlammer
                 e.Graphics.FillPolygon(tfill, New PointF() {New PointF(0, 0), New PointF(Me.Width, 0), New PointF(Me.Width, Me.Height - tKick), New PointF(Me.Width - tKick, Me.Height - tKick)})
                 tfill.Dispose()
             Case EnumDrawingType.Image
-                Dim tfill As New SolidBrush(Color2)
                 ' The source rectangle is only the first pixel row of smImgTop, stretched over the
                 ' full height at the image's own width. smImgBottom is drawn afterwards at its
                 ' natural size against the bottom edge, so it covers the lower end of that
                 ' stretched strip; swapping the two calls would hide the bottom image.
-                e.Graphics.DrawImage(smImgTop, New Rectangle(0, 0, CInt(smImgTop.Width / 1), Me.Height), New Rectangle(0, 0, CInt(smImgTop.Width / 1), 1), System.Drawing.GraphicsUnit.Pixel)
-                e.Graphics.DrawImage(smImgBottom, New Rectangle(0, CInt(Me.Height - smImgBottom.Height / 1), CInt(smImgBottom.Width / 1), CInt(smImgBottom.Height / 1)))
-                tfill.Dispose()
+                e.Graphics.DrawImage(smImgTop, New Rectangle(0, 0, smImgTop.Width, Me.Height), New Rectangle(0, 0, smImgTop.Width, 1), System.Drawing.GraphicsUnit.Pixel)
+                e.Graphics.DrawImage(smImgBottom, New Rectangle(0, Me.Height - smImgBottom.Height, smImgBottom.Width, smImgBottom.Height))
             Case EnumDrawingType.DiagCirc2
                 Dim tfill As New SolidBrush(Color2)
                 Dim tKick As Integer = Me.Width \ 3
@@ -248,14 +245,12 @@ Public Class WADODKlammer2
         Select Case mDrawingType
             Case EnumDrawingType.Ellipse
                 Dim tfill As New SolidBrush(mColor2)
-                Dim tKick As Integer = Me.Width \ 3
                 e.Graphics.FillPie(tfill, 0, 0 - Me.Height, 2 * Me.Width, 2 * Me.Height, 90, 90)
                 tfill.Dispose()
             ' The filled quarter is then outlined along its curve only; DrawArc does not stroke
             ' the two straight edges.
             Case EnumDrawingType.Ellipse2
                 Dim tfill As New SolidBrush(mColor2)
-                Dim tKick As Integer = Me.Width \ 3
                 e.Graphics.FillPie(tfill, 0, 0 - Me.Height, 2 * Me.Width, 2 * Me.Height, 90, 90)
                 tfill.Dispose()
                 Dim tpen As New System.Drawing.Pen(mColor1)
@@ -306,7 +301,7 @@ Public Class WADODKlammer2
     ''' WADODKlammer2 does not set ResizeRedraw, so this invalidation is what makes the shapes
     ''' follow a new size.
     ''' </summary>
-    Private Sub WADODKlammer_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub WADODKlammer2_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         Me.Invalidate()
     End Sub
 End Class
@@ -422,9 +417,9 @@ Public Class WADODQuadButton
         ' Den Text...
         If Not Me.Text Is Nothing Then
             ' Text is drawn last, over the frames, starting one pixel above the client area.
-            Dim tFont As New SolidBrush(Me.ForeColor)
-            e.Graphics.DrawString(Me.Text, Me.Font, tFont, 2, -1)
-            tFont.Dispose()
+            Dim tTextBrush As New SolidBrush(Me.ForeColor)
+            e.Graphics.DrawString(Me.Text, Me.Font, tTextBrush, 2, -1)
+            tTextBrush.Dispose()
         End If
 
         tPen.Dispose()
@@ -560,11 +555,11 @@ Public Class WADODQuadButton2
 
         ' Den Text...
         If Not Me.Text Is Nothing Then
-            Dim tFont As New SolidBrush(Me.ForeColor)
+            Dim tTextBrush As New SolidBrush(Me.ForeColor)
             ' TextKickX and TextKickY shift the text origin from (2, -1); with 3 and 2 it lands at
             ' (5, 1). Negative values move it past the edge, where it is clipped.
-            e.Graphics.DrawString(Me.Text, Me.Font, tFont, 2 + mTextKickX, -1 + mTextKickY)
-            tFont.Dispose()
+            e.Graphics.DrawString(Me.Text, Me.Font, tTextBrush, 2 + mTextKickX, -1 + mTextKickY)
+            tTextBrush.Dispose()
         End If
 
         tPen.Dispose()
@@ -697,9 +692,9 @@ Public Class WADODQuadButtonBorderless
 
         ' Den Text...
         If Not Me.Text Is Nothing Then
-            Dim tFont As New SolidBrush(Me.ForeColor)
-            e.Graphics.DrawString(Me.Text, Me.Font, tFont, 1 + mTextKickX, -1 + mTextKickY)
-            tFont.Dispose()
+            Dim tTextBrush As New SolidBrush(Me.ForeColor)
+            e.Graphics.DrawString(Me.Text, Me.Font, tTextBrush, 1 + mTextKickX, -1 + mTextKickY)
+            tTextBrush.Dispose()
         End If
 
         tPen.Dispose()
@@ -835,9 +830,9 @@ Public Class WADODQuadButtonBorderlessImage
 
         ' Den Text...
         If Not Me.Text Is Nothing Then
-            Dim tFont As New SolidBrush(Me.ForeColor)
-            e.Graphics.DrawString(Me.Text, Me.Font, tFont, 1 + mTextKickX, -1 + mTextKickY)
-            tFont.Dispose()
+            Dim tTextBrush As New SolidBrush(Me.ForeColor)
+            e.Graphics.DrawString(Me.Text, Me.Font, tTextBrush, 1 + mTextKickX, -1 + mTextKickY)
+            tTextBrush.Dispose()
         End If
 
         tPen.Dispose()

@@ -238,7 +238,7 @@ Partial Public Class WADODQuadIconButton
         Else
             ' The image is drawn at its own pixel size from the top-left, not scaled to the
             ' control.
-            e.Graphics.DrawImage(MyBase.Image, 0, 0, CInt(MyBase.Image.Width / 1), CInt(MyBase.Image.Height / 1))
+            e.Graphics.DrawImage(MyBase.Image, 0, 0, MyBase.Image.Width, MyBase.Image.Height)
         End If
 
 
@@ -248,9 +248,6 @@ Partial Public Class WADODQuadIconButton
             Dim PenFoc As New Pen(Color.Black, 1)
             PenFoc.DashStyle = Drawing2D.DashStyle.Dot
             e.Graphics.DrawRectangle(PenFoc, 2, 2, Width - 5, Height - 5)
-            PenFoc.Dispose()
-        Else
-            Dim PenFoc As New Pen(SystemColors.InactiveBorder)
             PenFoc.Dispose()
         End If
 
