@@ -90,7 +90,7 @@ Partial Public Class CtlColorField
 
       MyBase.Width = iWidth
       ' SetNode overwrites this and pins the base height at 16.
-      MyBase.Height = iHeight + 0
+      MyBase.Height = iHeight
 
       SetNode(iParam)
       mInitializing = False
@@ -169,33 +169,33 @@ Partial Public Class CtlColorField
     ''' IsNotSet takes precedence over IsDifferent. SetFont applies the same order but leaves the
     ''' background unchanged.
     ''' </summary>
-    Friend Shared Sub SetBCFont(ByVal i As Control, ByVal iPSPar As WADcParameterInstance)
+    Friend Shared Sub SetBCFont(ByVal iControl As Control, ByVal iPSPar As WADcParameterInstance)
       If iPSPar.IsNotSet = True Then
-         i.Font = WADPropertyGridColors.cFontNotSet
-         i.BackColor = WADPropertyGridColors.cBGColorNotSet
+         iControl.Font = WADPropertyGridColors.cFontNotSet
+         iControl.BackColor = WADPropertyGridColors.cBGColorNotSet
       ElseIf iPSPar.IsDifferent = True Then
-         i.Font = WADPropertyGridColors.cFontDifferent
-         i.BackColor = WADPropertyGridColors.cBGColorDifferent
+         iControl.Font = WADPropertyGridColors.cFontDifferent
+         iControl.BackColor = WADPropertyGridColors.cBGColorDifferent
       Else
-         i.Font = WADPropertyGridColors.cFontSame
-         i.BackColor = WADPropertyGridColors.cBGColorSame
+         iControl.Font = WADPropertyGridColors.cFontSame
+         iControl.BackColor = WADPropertyGridColors.cBGColorSame
       End If
    End Sub
-   Friend Shared Sub SetFont(ByVal i As Control, ByVal iPSPar As WADcParameterInstance)
+   Friend Shared Sub SetFont(ByVal iControl As Control, ByVal iPSPar As WADcParameterInstance)
         If iPSPar.IsNotSet = True Then
-            i.Font = WADPropertyGridColors.cFontNotSet
+            iControl.Font = WADPropertyGridColors.cFontNotSet
         ElseIf iPSPar.IsDifferent = True Then
-            i.Font = WADPropertyGridColors.cFontDifferent
+            iControl.Font = WADPropertyGridColors.cFontDifferent
         Else
-            i.Font = WADPropertyGridColors.cFontSame
+            iControl.Font = WADPropertyGridColors.cFontSame
         End If
     End Sub
    Private Sub SetValue()
       SetBCFont(Me.ctlText, mPSParameter)
       SetBCFont(Me, mPSParameter)
         ' PrevValue supplies the fallback color shown while Value parses to Empty.
-        oOrgColor = New ExtendedColor(CType(mPSParameter.PrevValue, String))
-        oColor = New ExtendedColor(CType(mPSParameter.Value, String))
+        oOrgColor = New ExtendedColor(mPSParameter.PrevValue)
+        oColor = New ExtendedColor(mPSParameter.Value)
         SetColor()
       PSParameterSet.ctlTooltip.SetToolTip(Me, mPSParameter.ValueDescription(False))
    End Sub

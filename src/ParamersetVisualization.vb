@@ -10,10 +10,10 @@ Public Class IPUCUpdateChangeEventArgs
     Friend RaiserControl As Control
     Friend TagPInstance As WADcParameterInstance
 
-    Friend Sub New(ByVal iIPUC As IWADParameterUC, ByVal iRaisercontrol As Control, ByVal iTagXel As WADcParameterInstance)
+    Friend Sub New(ByVal iIPUC As IWADParameterUC, ByVal iRaisercontrol As Control, ByVal iTagPInstance As WADcParameterInstance)
         IPUC = iIPUC
         RaiserControl = iRaisercontrol
-        TagPInstance = iTagXel
+        TagPInstance = iTagPInstance
     End Sub
 
 End Class

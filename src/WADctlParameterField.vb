@@ -137,7 +137,7 @@ Public Class WADctlParameterField
             Width = MyBase.Width
         End Get
         Set(ByVal Value As Integer)
-            MyBase.Width = (Value)
+            MyBase.Width = Value
         End Set
     End Property
 
@@ -361,13 +361,13 @@ Public Class WADctlParameterField
     End Property
 
     Private mFirstColWidth As Integer = 0
-    Private i_mVHSubdialog As Boolean = False
+    Private m_mVHSubDialog As Boolean = False
     Public Property mVHSubDialog() As Boolean Implements WADfieldctlServices.IWADFieldCtl.mVHSubDialog
         Get
-            Return i_mVHSubdialog
+            Return m_mVHSubDialog
         End Get
         Set(ByVal Value As Boolean)
-            i_mVHSubdialog = Value
+            m_mVHSubDialog = Value
         End Set
     End Property
 

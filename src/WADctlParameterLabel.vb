@@ -173,16 +173,16 @@ Partial Public Class WADctlParameterLabel
     End Sub
 
     Private Shared Sub SetBCFont( _
-      ByVal i As System.Windows.Forms.Control _
+      ByVal iControl As System.Windows.Forms.Control _
     , ByVal iPSPar As WADcParameterInstance)
-        i.Font = WADPropertyGridColors.cFontLabel
-        i.BackColor = WADPropertyGridColors.cBGColorLabel
+        iControl.Font = WADPropertyGridColors.cFontLabel
+        iControl.BackColor = WADPropertyGridColors.cBGColorLabel
     End Sub
 
     Private Shared Sub SetFont( _
-                                      ByVal i As System.Windows.Forms.Control _
+                                      ByVal iControl As System.Windows.Forms.Control _
                                     , ByVal iPSPar As WADcParameterInstance)
-        i.Font = WADPropertyGridColors.cFontLabel
+        iControl.Font = WADPropertyGridColors.cFontLabel
     End Sub
 
 
@@ -199,9 +199,9 @@ Partial Public Class WADctlParameterLabel
     ''' Only direct children are visited, not controls nested inside ctlPanel.
     ''' </summary>
     Friend Sub RefreshControl() Implements IWADParameterUC.RefreshControl
-        For Each i As System.Windows.Forms.Control In Me.Controls
-            If TypeOf i Is IWADParameterUC Then
-                CType(i, IWADParameterUC).RefreshControl()
+        For Each lCtl As System.Windows.Forms.Control In Me.Controls
+            If TypeOf lCtl Is IWADParameterUC Then
+                CType(lCtl, IWADParameterUC).RefreshControl()
             End If
         Next
     End Sub
@@ -211,9 +211,9 @@ Partial Public Class WADctlParameterLabel
     ''' </summary>
     Friend Sub DetachNode() Implements IWADParameterUC.DetachNode
         Try
-            For Each i As System.Windows.Forms.Control In Me.Controls
-                If TypeOf i Is IWADParameterUC Then
-                    CType(i, IWADParameterUC).DetachNode()
+            For Each lCtl As System.Windows.Forms.Control In Me.Controls
+                If TypeOf lCtl Is IWADParameterUC Then
+                    CType(lCtl, IWADParameterUC).DetachNode()
                 End If
             Next
             mPSParameter = Nothing

@@ -54,7 +54,7 @@ Public Class WADctlTSDDComboBox
             Me.Tag = value
       mDTVInitialized = False
       BeginUpdate()
-      Dim tmp2 As Boolean = mInitializing
+      Dim lOldInit As Boolean = mInitializing
       mInitializing = True
       Me.SetDataSource(GetDefaultTrivialDTV(value), True)
             If (value.MDParam.F4TYPE <> "LI") AndAlso (PubSettings.AppSettings.ExpertMode) Then
@@ -67,7 +67,7 @@ Public Class WADctlTSDDComboBox
             Me.DropDownStyle = ComboBoxStyle.DropDownList
          End If
       End If
-      mInitializing = tmp2
+      mInitializing = lOldInit
       EndUpdate()
     End Set
   End Property
@@ -156,13 +156,13 @@ Public Class WADctlTSDDComboBox
         End If
         If Not mDTVInitialized Then
 
-            Dim tmp1 As Boolean = mInitializing
+            Dim lOldInit As Boolean = mInitializing
             ' The flag stays True while fetching and replacing the list, so SelectedKeyChanged
             ' events raised meanwhile are not recorded as user changes.
             mInitializing = True
             Dim msDtv As WADKeyValueSet = WADF4HelpProvider.getDtv(iValue)
-            mInitializing = tmp1
-            Dim tmp2 As Boolean = mInitializing
+            mInitializing = lOldInit
+            Dim lOldInitFill As Boolean = mInitializing
 
             mInitializing = True
             SetDataSource(msDtv, False)
@@ -180,7 +180,7 @@ Public Class WADctlTSDDComboBox
             ' Replacing the data source drops the selection, so the parameter's value is selected
             ' again and then pushed through PerformRecordChange.
             SetValueFromNode(iValue)
-            mInitializing = tmp2
+            mInitializing = lOldInitFill
             Me.Text = iValue.Value
             PerformRecordChange()
         End If
@@ -206,10 +206,10 @@ Public Class WADctlTSDDComboBox
             If (value = "%NV%") Then
                 oIndetermined = True
             Else
-                Dim tmp1 As Boolean = mInitializing
+                Dim lOldInit As Boolean = mInitializing
                 mInitializing = True
                 MyBase.Text = value
-                mInitializing = tmp1
+                mInitializing = lOldInit
             End If
         End Set
     End Property
@@ -368,18 +368,18 @@ Public Class WADctlTSDDComboBox
           ForeColor = WADPropertyGridColors.cFGColorMandatory
           ' The key is reset under mInitializing so the resulting SelectedKeyChanged does not call
           ' back into this method.
-          Dim tmp As Boolean = mInitializing
+          Dim lOldInit As Boolean = mInitializing
           mInitializing = True
           MyBase.SetKey("%NM%")
-          mInitializing = tmp
+          mInitializing = lOldInit
         Else
           BackColor = WADPropertyGridColors.cBGColorNotSet
           [Font] = WADPropertyGridColors.cFontNotSet
           ForeColor = WADPropertyGridColors.cFGColorNotSet
-          Dim tmp As Boolean = mInitializing
+          Dim lOldInit As Boolean = mInitializing
           mInitializing = True
           MyBase.SetKey("%NV%")
-          mInitializing = tmp
+          mInitializing = lOldInit
         End If
       End If
     Else
@@ -420,7 +420,7 @@ Public Class WADctlTSDDComboBox
 
   Private Sub SetDefaultItem()
     If Not me.DataSource is Nothing Then
-      Dim tmp2 As Boolean = mInitializing
+      Dim lOldInit As Boolean = mInitializing
       mInitializing = True
       BeginUpdate()
         Try
@@ -430,7 +430,7 @@ Public Class WADctlTSDDComboBox
              Log.Debug.Fail("WHY" + ex.Message + ex.StackTrace, "")
         End Try
         EndUpdate()
-        mInitializing = tmp2
+        mInitializing = lOldInit
     End If
   End Sub
   Protected Sub On_TextChanged(ByVal es As Object, ByVal e As EventArgs) Handles MyBase.SelectedKeyChanged
@@ -508,24 +508,24 @@ Public Class WADctlTSDDComboBox
         End If
     End Sub
     Private Sub SetValueFromNode(ByVal iNode As System.Xml.XmlElement)
-        Dim tmp2 As Boolean = mInitializing
+        Dim lOldInit As Boolean = mInitializing
         mInitializing = True
             If iNode.GetAttribute("value") = "%NV%" Then
                 SetDefaultItem()
             Else
                 SetInitialValue(iNode.GetAttribute("value"), iNode.GetAttribute("text"))
             End If
-        mInitializing = tmp2
+        mInitializing = lOldInit
     End Sub
     Private Sub SetValueFromNode(ByVal iNode As WADcParameterInstance)
-        Dim tmp2 As Boolean = mInitializing
+        Dim lOldInit As Boolean = mInitializing
         mInitializing = True
         If iNode.IsNotSet Then
             SetDefaultItem()
         Else
             SetInitialValue(iNode.Value, iNode.ValueText(False))
         End If
-        mInitializing = tmp2
+        mInitializing = lOldInit
     End Sub
     ''' <summary>
     ''' Builds a one-entry list from the parameter's own value so the control can show it without
@@ -537,8 +537,8 @@ Public Class WADctlTSDDComboBox
         ' smCnt wraps before reaching Int64.MaxValue to avoid an overflow exception. After
         ' 9223372036854775803 it continues at -9223372036854775807.
         smCnt += 1
-        If smCnt > 9223372036854775802 Then
-            smCnt = -9223372036854775807
+        If smCnt > Int64.MaxValue - 5 Then
+            smCnt = Int64.MinValue + 1
         End If
         Dim lNewKey As String = com.sap.bi.et.common.BExGUID.GetGuid25()
         Dim lValue As String = iNode.ValueText(False)
@@ -578,7 +578,7 @@ Public Class WADctlTSDDComboBox
     ''' The display-mode toggle only redraws. The expert-mode toggle makes non-LI parameters
     ''' editable and keeps LI lists fixed unless the value help is unavailable.
     ''' </summary>
-    Private Sub ctlTSDDComboBox2_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub WADctlTSDDComboBox_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         If GlobalConst.KeyShortCuts.cToggleDisplayMode.isKey(e) Then
             PubSettings.AppSettings.ToggleTechNameMode()
             e.Handled = True

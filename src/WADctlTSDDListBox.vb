@@ -298,8 +298,7 @@ Public Class WADctlTSDDListBox
                 ForeColor = WADServices.WADPropertyGridColors.cFGColorWarning
             End If
 
-            Dim idsc2 As Global.com.sap.bi.et.common.BExControls.BExBCTwoColumnDD.IBExCBItemKeyText = com.sap.bi.et.wad.WADServices.WADKeyValueSet.GetValueKey(CType(DataSource, System.Collections.IList), KeyText)
-            SelectedItem = idsc2
+            SelectedItem = com.sap.bi.et.wad.WADServices.WADKeyValueSet.GetValueKey(CType(DataSource, System.Collections.IList), KeyText)
         End If
 
     End Sub

@@ -272,7 +272,7 @@ Partial Friend Class WADfieldctlServices
         If E.EbtnMoreFH.Visible Then
             ' Example: EWidth 300, first column 100 and button 20 give 300-100-5-20 = 175.
             ' Math.Max stops a narrow grid from giving a negative width.
-            CType(E.EctlText, Control).Width = Math.Max(0, E.EWidth - E.EmFirstColWidth + -5 - E.EbtnMoreFH.Width)
+            CType(E.EctlText, Control).Width = Math.Max(0, E.EWidth - E.EmFirstColWidth - 5 - E.EbtnMoreFH.Width)
         Else
             ' Without the button, the same example gives 300-100+2 = 202.
             CType(E.EctlText, Control).Width = E.EWidth - E.EmFirstColWidth + 2
@@ -288,7 +288,7 @@ Partial Friend Class WADfieldctlServices
         If Not E.EctlColField Is Nothing Then
             ' The panel width minus 2. SetValue creates the field at panel width minus 5, and this
             ' widens it.
-            CType(E.EctlColField, Control).Width = E.EctlPanel.Width - 3 + 1
+            CType(E.EctlColField, Control).Width = E.EctlPanel.Width - 2
         End If
 
     End Sub
@@ -298,9 +298,7 @@ Partial Friend Class WADfieldctlServices
     ''' disabled earlier, as for dtl or sub-dialog mode, stays disabled.
     ''' </summary>
     Friend Shared Sub SetEnabled(ByVal E As IWADFieldCtl)
-        Dim P As WADServices.WADcParameterInstance = E.mPSParameter
-
-        Dim [readonly] As Boolean = P.IsReadOnly
+        Dim [readonly] As Boolean = E.mPSParameter.IsReadOnly
         If [readonly] Then
             If E.EbtnMoreFH.Visible Then E.EbtnMoreFH.Enabled = Not [readonly]
             If Not (E.EctlText Is Nothing) Then
@@ -311,9 +309,9 @@ Partial Friend Class WADfieldctlServices
             End If
             If Not (E.EctlCheck Is Nothing) Then
                 E.EctlCheck.Enabled = Not [readonly]
-                If [readonly] Then CType(E.EctlCheck, ButtonBase).BackColor = wadservices.WADPropertyGridColors.cBGColorReadonly
+                If [readonly] Then E.EctlCheck.BackColor = wadservices.WADPropertyGridColors.cBGColorReadonly
             End If
-            If Not [readonly] Then CType(E.EctlCheck, ButtonBase).BackColor = wadservices.WADPropertyGridColors.cBGColorReadonly
+            If Not [readonly] Then E.EctlCheck.BackColor = wadservices.WADPropertyGridColors.cBGColorReadonly
 
             If Not (E.EctlTSDD Is Nothing) Then
                 CType(E.EctlTSDD, Control).Enabled = Not [readonly]
@@ -323,7 +321,7 @@ Partial Friend Class WADfieldctlServices
             If Not E.EctlColField Is Nothing Then
                 E.EctlColField.Enabled = Not [readonly]
                 If [readonly] Then E.EctlColField.BackColor = wadservices.WADPropertyGridColors.cBGColorReadonly
-                CType(E.EctlColField, Control).Width = E.EctlPanel.Width - 3 + 1
+                CType(E.EctlColField, Control).Width = E.EctlPanel.Width - 2
 
             End If
 
@@ -334,18 +332,18 @@ Partial Friend Class WADfieldctlServices
     ''' NotSet takes precedence over Different, and Different over Same. Both font and background
     ''' follow that state.
     ''' </summary>
-    Friend Shared Sub SetBCFont(ByVal i As Control, ByVal iPSPar As WADServices.WADcParameterInstance)
+    Friend Shared Sub SetBCFont(ByVal iControl As Control, ByVal iPSPar As WADServices.WADcParameterInstance)
 
 
         If iPSPar.IsNotSet Then
-            i.Font = wadservices.WADPropertyGridColors.cFontNotSet
-            i.BackColor = wadservices.WADPropertyGridColors.cBGColorNotSet
+            iControl.Font = wadservices.WADPropertyGridColors.cFontNotSet
+            iControl.BackColor = wadservices.WADPropertyGridColors.cBGColorNotSet
         ElseIf iPSPar.IsDifferent Then
-            i.Font = wadservices.WADPropertyGridColors.cFontDifferent
-            i.BackColor = wadservices.WADPropertyGridColors.cBGColorDifferent
+            iControl.Font = wadservices.WADPropertyGridColors.cFontDifferent
+            iControl.BackColor = wadservices.WADPropertyGridColors.cBGColorDifferent
         Else
-            i.Font = wadservices.WADPropertyGridColors.cFontSame
-            i.BackColor = wadservices.WADPropertyGridColors.cBGColorSame
+            iControl.Font = wadservices.WADPropertyGridColors.cFontSame
+            iControl.BackColor = wadservices.WADPropertyGridColors.cBGColorSame
         End If
 
     End Sub
@@ -353,17 +351,17 @@ Partial Friend Class WADfieldctlServices
     ''' <summary>
     ''' Uses the same precedence as SetBCFont but leaves the background color untouched.
     ''' </summary>
-    Friend Shared Sub SetFont(ByVal i As Control, ByVal iPSPar As WADServices.WADcParameterInstance)
+    Friend Shared Sub SetFont(ByVal iControl As Control, ByVal iPSPar As WADServices.WADcParameterInstance)
 
 
         If iPSPar.IsNotSet Then
-            i.Font = wadservices.WADPropertyGridColors.cFontNotSet
+            iControl.Font = wadservices.WADPropertyGridColors.cFontNotSet
 
         ElseIf iPSPar.IsDifferent Then
-            i.Font = wadservices.WADPropertyGridColors.cFontDifferent
+            iControl.Font = wadservices.WADPropertyGridColors.cFontDifferent
 
         Else
-            i.Font = wadservices.WADPropertyGridColors.cFontSame
+            iControl.Font = wadservices.WADPropertyGridColors.cFontSame
         End If
 
     End Sub
@@ -374,8 +372,8 @@ Partial Friend Class WADfieldctlServices
     ''' Accepts "True", "X" and "true". Any other text, including Nothing or an empty string, counts
     ''' as False.
     ''' </summary>
-    Private Shared Function IsTrue(ByVal u As String) As Boolean
-        Return u = True.ToString OrElse u = "X" OrElse u = "true" '#104237
+    Private Shared Function IsTrue(ByVal iText As String) As Boolean
+        Return iText = True.ToString OrElse iText = "X" OrElse iText = "true" '#104237
     End Function
 
     ''' <summary>
@@ -414,8 +412,8 @@ Partial Friend Class WADfieldctlServices
 
                         E.EctlCheck.SetValue()
 
-                        CType(E.EctlCheck, Control).AccessibleName = String.Concat(cStringParameter, " ", E.mPSParameter.LabelText, ".", cStringCheckBox)
-                        PSParameterSet.ctlTooltip.SetToolTip(CType(E.EctlCheck, Control), E.mPSParameter.ValueDescription(False))
+                        E.EctlCheck.AccessibleName = String.Concat(cStringParameter, " ", E.mPSParameter.LabelText, ".", cStringCheckBox)
+                        PSParameterSet.ctlTooltip.SetToolTip(E.EctlCheck, E.mPSParameter.ValueDescription(False))
                     Case WADServices.WADcMDParam.ENUMTypeName.String
                         E.EctlText.Init(E.mPSParameter)
 
@@ -542,16 +540,16 @@ Partial Friend Class WADfieldctlServices
                 Dim mPop As New WADdlgParameterPopup
                 mPop.SetNode(CType(CType(e.EctlText, Control).Tag, WADServices.WADcParameterInstance), True)
 
-                AddHandler CType(mPop, IWADParameterUC).PriorUpdate, AddressOf e.EchoPriorUpdate
+                AddHandler mPop.PriorUpdate, AddressOf e.EchoPriorUpdate
 
 
                 'Das ist ein Sonderfall. Ich muss den Parameter aus dem Subnode 
 
-                wadconst.WADDialogStarter.ShowDialog(CType(mPop, Form), Nothing, Nothing, Nothing)
+                wadconst.WADDialogStarter.ShowDialog(mPop, Nothing, Nothing, Nothing)
 
                 ' The handler is removed and the node detached before Dispose, so the disposed
                 ' popup keeps no link to this field or its parameter.
-                RemoveHandler CType(mPop, IWADParameterUC).PriorUpdate, AddressOf e.EchoPriorUpdate
+                RemoveHandler mPop.PriorUpdate, AddressOf e.EchoPriorUpdate
 
                 mPop.DetachNode()
 

@@ -136,13 +136,8 @@ Public Class WADctlQSTextBox
 
     Private Sub SetTheDefaultValue()
         ' The flag is set after Text, whose setter clears it for an empty indetermined text.
-        If oIndetermined Then
-            Text = oIndeterminedText
-            oIndetermined = True
-        Else
-            Text = oIndeterminedText
-            oIndetermined = True
-        End If
+        Text = oIndeterminedText
+        oIndetermined = True
         ' The True flag is passed on to SetTextForced as the default-value marker.
         SetValue(True)
         ' PriorUpdate and PostUpdate bracket the write to the Tag node, in the same order as
