@@ -13,25 +13,25 @@ Partial Public Class CtlCollectionLine
 
 #End Region
 
-    Friend Sub New(ByVal iNr As String, ByVal iSampleLine As EnumLineType)
+    Friend Sub New(ByVal iNr As String, ByVal iLineType As EnumLineType)
         MyBase.new()
         InitializeComponent()
-        Me.pnlSelectionBtn.Text = CStr(IIf(iSampleLine = EnumLineType.UnNumbered, "(" & iNr & ")", iNr))
+        Me.pnlSelectionBtn.Text = CStr(IIf(iLineType = EnumLineType.UnNumbered, "(" & iNr & ")", iNr))
         Me.mInitializing = False
-        If iSampleLine = EnumLineType.Label Then
+        If iLineType = EnumLineType.Label Then
             Me.pnlSelectionBtn.Image = Nothing
             Me.pnlSelectionBtn.BackColor = System.Drawing.Color.Red
             Me.pnlSelectionBtn.Text = " "
             Me.pnlSelectionBtn.Enabled = False
         End If
-        fSampleLine = iSampleLine
-        ' Runs after fSampleLine is set and only deselects, so no SelectionChanged is raised while
+        fLineType = iLineType
+        ' Runs after fLineType is set and only deselects, so no SelectionChanged is raised while
         ' constructing.
         Me.Selected = False
         Me.pnlSelectionBtn.Image = PropColors.cImgHeadNotSelected
         ' Overrides the image and colour that Selected = False just set, so label lines keep the
         ' plain head. The button stays disabled from above.
-        If iSampleLine = EnumLineType.Label Then
+        If iLineType = EnumLineType.Label Then
             Me.pnlSelectionBtn.Image = PropColors.cImgHeadPlain
             Me.pnlSelectionBtn.BackColor = WADServices.WADPropertyGridColors.cBGCompositeLineUnSelected
         End If
@@ -67,7 +67,7 @@ Partial Public Class CtlCollectionLine
     ''' <summary>
     ''' Lines built with the parameterless constructor stay Numbered.
     ''' </summary>
-    Friend fSampleLine As EnumLineType = EnumLineType.Numbered
+    Friend fLineType As EnumLineType = EnumLineType.Numbered
 
     Protected oSelected As Boolean
 
@@ -230,14 +230,14 @@ Partial Public Class CtlCollectionLine
 
     Public Sub Clicked(ByVal e As Object, ByVal iargs As System.EventArgs) Handles pnlSelectionBtn.Click
         ' Sample and Label lines cannot be selected by clicking.
-        If (Me.fSampleLine = EnumLineType.Numbered OrElse Me.fSampleLine = EnumLineType.UnNumbered) Then
+        If (Me.fLineType = EnumLineType.Numbered OrElse Me.fLineType = EnumLineType.UnNumbered) Then
             oSelected = Not oSelected
             SetColorAndAlign()
         End If
     End Sub
 
     Public Sub Tab(ByVal e As Object, ByVal iargs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
-        If (Me.fSampleLine = EnumLineType.Numbered OrElse Me.fSampleLine = EnumLineType.UnNumbered) Then
+        If (Me.fLineType = EnumLineType.Numbered OrElse Me.fLineType = EnumLineType.UnNumbered) Then
             ' Tab toggles the selection as a click does; Delete asks the owner to remove the row.
             If WADconst.GlobalConst.KeyShortCuts.cTab.isKey(iargs) Then
                 Clicked(Nothing, Nothing)
@@ -251,7 +251,7 @@ Partial Public Class CtlCollectionLine
     Public Sub Tab2(ByVal e As Object, ByVal iargs As System.Windows.Forms.KeyEventArgs) Handles pnlSelectionBtn.KeyDown
         ' Label lines pass this check, but Clicked and RaiseRowDeleted ignore them, so only
         ' Numbered and UnNumbered react.
-        If (Not (Me.fSampleLine = EnumLineType.Sample)) Then
+        If (Not (Me.fLineType = EnumLineType.Sample)) Then
             If WADconst.GlobalConst.KeyShortCuts.cTab.isKey(iargs) Then
                 Clicked(Nothing, Nothing)
             End If
@@ -263,7 +263,7 @@ Partial Public Class CtlCollectionLine
 
 
     Public Sub Handle_Enter(ByVal e As Object, ByVal iargs As System.EventArgs) Handles pnlSelectionBtn.Enter
-        If (Me.fSampleLine = EnumLineType.Numbered OrElse Me.fSampleLine = EnumLineType.UnNumbered) Then
+        If (Me.fLineType = EnumLineType.Numbered OrElse Me.fLineType = EnumLineType.UnNumbered) Then
             ' A mouse press gives focus and also fires Click, which toggles. Selecting here as
             ' well would let Click toggle the row straight back off.
             If System.Windows.Forms.Control.MouseButtons = Windows.Forms.MouseButtons.None Then
@@ -273,7 +273,7 @@ Partial Public Class CtlCollectionLine
     End Sub
 
     Public Sub Handle_leave(ByVal e As Object, ByVal iargs As System.EventArgs) Handles pnlSelectionBtn.Leave
-        If (Me.fSampleLine = EnumLineType.Numbered OrElse Me.fSampleLine = EnumLineType.UnNumbered) Then
+        If (Me.fLineType = EnumLineType.Numbered OrElse Me.fLineType = EnumLineType.UnNumbered) Then
             ' Keeps the selection while a mouse button or Shift is held, so clicking another row
             ' or extending with Shift does not clear it.
             If (System.Windows.Forms.Control.MouseButtons = Windows.Forms.MouseButtons.None) AndAlso (Control.ModifierKeys And Keys.Shift) = 0 Then
@@ -311,18 +311,18 @@ Partial Public Class CtlCollectionLine
 #Region "Row-related"
 
     Friend Sub RaiseRowDeleted()
-        If (Me.fSampleLine = EnumLineType.Numbered OrElse Me.fSampleLine = EnumLineType.UnNumbered) Then
+        If (Me.fLineType = EnumLineType.Numbered OrElse Me.fLineType = EnumLineType.UnNumbered) Then
             RaiseEvent RowDeleted(Me, Nothing)
         End If
     End Sub
     Friend Sub RaiseMoveUp()
-        If (Me.fSampleLine = EnumLineType.Numbered OrElse Me.fSampleLine = EnumLineType.UnNumbered) Then
+        If (Me.fLineType = EnumLineType.Numbered OrElse Me.fLineType = EnumLineType.UnNumbered) Then
             RaiseEvent MoveUp(Me, Nothing)
         End If
     End Sub
     Friend Sub RaiseMoveDown()
         ' The closing UnNumbered line may move up but never down.
-        If (Me.fSampleLine = EnumLineType.Numbered) Then
+        If (Me.fLineType = EnumLineType.Numbered) Then
             RaiseEvent MoveDown(Me, Nothing)
         End If
     End Sub
@@ -335,7 +335,7 @@ Partial Public Class CtlCollectionLine
     Private pLastNumber As String = ""
     Friend Sub SetNumber(ByVal iString As String, ByVal iRefreshing As Boolean)
         Dim iNeueString As String = iString
-        Select Case Me.fSampleLine
+        Select Case Me.fLineType
             Case EnumLineType.Sample
                 pnlSelectionBtn.Text = "*"
                 iNeueString = "*"

@@ -169,11 +169,11 @@ Public Class ctlChoiceVertical
         End If
         mPSParameter = iNode
         ' The line starts to the right of the 16-pixel button and is 16 high.
-        Me.mChoiceLine = New WADctlParameterLine(CType(iNode, WADServices.WADcParameterInstance), 16, 0, MyBase.Width - 16, 16, False, mFirstColWidthRec, 1)
+        Me.mChoiceLine = New WADctlParameterLine(iNode, 16, 0, MyBase.Width - 16, 16, False, mFirstColWidthRec, 1)
         SetChoiceLine()
         Me.Controls.Add(Me.mChoiceLine)
 
-        ' Added further instrumentation (PriorUpdate is echoed by mChoiceLine_PriorUpdate):
+        ' PriorUpdate is echoed by mChoiceLine_PriorUpdate; these two are forwarded here:
         AddHandler Me.mChoiceLine.UCSizeChanged, AddressOf Me.Handle_UCSizeChanged
         AddHandler Me.mChoiceLine.PostUpdate, AddressOf EchoPostUpdate
 
@@ -215,11 +215,11 @@ Public Class ctlChoiceVertical
         Else
             ' The heading adds 16 and the spacing adds 2. For example, a 112-pixel panel gives
             ' 130, with content 114 and bracket 112.
-            Me.mExpandedHeight = Me.pnlPropPanel.Height + 16 + 2
+            Me.mExpandedHeight = Me.pnlPropPanel.Height + 16 + cExtraSpaceAfterGroup
             Me.mExpandedHeight = Math.Max(16, Me.mExpandedHeight)
             MyBase.Height = Me.mExpandedHeight
-            Me.pnlPanelContent.Height = Me.pnlPropPanel.Height + 2
-            Me.pnlLeftGraphics.Height = Me.mExpandedHeight - 16 - 2
+            Me.pnlPanelContent.Height = Me.pnlPropPanel.Height + cExtraSpaceAfterGroup
+            Me.pnlLeftGraphics.Height = Me.mExpandedHeight - 16 - cExtraSpaceAfterGroup
             CType(Me.pnlPropPanel, Control).Height = Me.pnlPropPanel.Height
             btnExpand.Tag = "-"
         End If
@@ -233,8 +233,8 @@ Public Class ctlChoiceVertical
 
     Private Sub SetHeightFrommYP()
         MyBase.Height = mExpandedHeight
-        Me.pnlPanelContent.Height = Me.pnlPropPanel.Height + 2
-        Me.pnlLeftGraphics.Height = Me.mExpandedHeight - 16 - 2
+        Me.pnlPanelContent.Height = Me.pnlPropPanel.Height + cExtraSpaceAfterGroup
+        Me.pnlLeftGraphics.Height = Me.mExpandedHeight - 16 - cExtraSpaceAfterGroup
         CType(Me.pnlPropPanel, Control).Height = Me.pnlPropPanel.Height
     End Sub
 
@@ -263,7 +263,7 @@ Public Class ctlChoiceVertical
             Else
                 ' This is the same height rule as in SetNodeChildren, so reopening restores the
                 ' size computed there.
-                Me.mExpandedHeight = Me.pnlPropPanel.Height + 16 + 2
+                Me.mExpandedHeight = Me.pnlPropPanel.Height + 16 + cExtraSpaceAfterGroup
             End If
             Me.mExpandedHeight = Math.Max(16, Me.mExpandedHeight)
             Me.SetHeightFrommYP()
@@ -277,7 +277,7 @@ Public Class ctlChoiceVertical
     End Sub
 
     Private Sub pnlPropPanel_UCSizeChanged() Handles pnlPropPanel.UCSizeChanged
-        Me.mExpandedHeight = Me.pnlPropPanel.Height + 16 + 2
+        Me.mExpandedHeight = Me.pnlPropPanel.Height + 16 + cExtraSpaceAfterGroup
         mExpandedHeight = Math.Max(16, Me.mExpandedHeight)
         Me.SetHeightFrommYP()
         RaiseEvent UCSizeChanged()
@@ -412,15 +412,15 @@ Public Class ctlChoiceVertical
 
     Private Sub MakeExpansionDescription()
 
-        Dim tempExpand As String
+        Dim lAccDescription As String
         ' "&1" takes the choice line's text, so this needs SetNode to have run with a node.
-        tempExpand = WADR3Text.WADText("936", "Collapse - Expand Button for Group &1.", Me.mChoiceLine.ctlText.Text)
+        lAccDescription = WADR3Text.WADText("936", "Collapse - Expand Button for Group &1.", Me.mChoiceLine.ctlText.Text)
         If CStr(Me.btnExpand.Tag) = "-" Then
-            Me.btnExpand.AccessibleName = tempExpand + " " + Me.cAccDescriptionExpanded + " " + Me.cAccDescriptionToDo
+            Me.btnExpand.AccessibleName = lAccDescription + " " + Me.cAccDescriptionExpanded + " " + Me.cAccDescriptionToDo
         ElseIf CStr(Me.btnExpand.Tag) = "x" Then
             Log.Debug.Assert(False, "Should not happen", "")
         Else
-            Me.btnExpand.AccessibleName = tempExpand + " " + Me.cAccDescriptionCollapsed + " " + Me.cAccDescriptionToDo
+            Me.btnExpand.AccessibleName = lAccDescription + " " + Me.cAccDescriptionCollapsed + " " + Me.cAccDescriptionToDo
         End If
 
 

@@ -351,19 +351,19 @@ Partial Public Class ctlOrderedCollectionBox
                 End If
 
                 Dim ilCont As ArrayList = iNode.ChildParams
-                Dim ixcp As WADcParameterInstance = Nothing
+                Dim iTemplate As WADcParameterInstance = Nothing
                 If Not ilCont Is Nothing Then
 
                     ' Item(0) is the template node. It is skipped inside the loop and shown by the
                     ' sample line added after it.
-                    ixcp = CType(ilCont.Item(0), WADcParameterInstance)
+                    iTemplate = CType(ilCont.Item(0), WADcParameterInstance)
                     Dim i As Integer = 0
-                    Dim idb As WADcParameterInstance
-                    For Each idb In ilCont
+                    Dim iRow As WADcParameterInstance
+                    For Each iRow In ilCont
                         If i <> 0 Then
                             ' Row indices are 1-based, matching the displayed numbers.
-                            idb.setIndex(mCount + 1)
-                            mCount += AddLine(idb, (mCount + 1).ToString, False)
+                            iRow.setIndex(mCount + 1)
+                            mCount += AddLine(iRow, (mCount + 1).ToString, False)
                         End If
                         i += 1
                     Next
@@ -371,7 +371,7 @@ Partial Public Class ctlOrderedCollectionBox
                     Exit Sub
                 End If
 
-                AddLine(ixcp, "*", True)
+                AddLine(iTemplate, "*", True)
             End If
 
             If mPSParameter.IsReadOnly Then
@@ -415,13 +415,13 @@ Partial Public Class ctlOrderedCollectionBox
                 End If
             End If
 
-            mExpandedHeight = mExpandedHeight + 2
+            mExpandedHeight = mExpandedHeight + cExtraSpaceAfterGroup
         End If
         MyBase.Height = mExpandedHeight
 
         pnlPanelContent.Height = MyBase.Height
         ' The bracket spans everything below the 16-pixel header, less 2 pixels.
-        pnlLeftClipper.Height = MyBase.Height - 16 - 2
+        pnlLeftClipper.Height = MyBase.Height - 16 - cExtraSpaceAfterGroup
 
     End Sub
 
@@ -510,7 +510,6 @@ Partial Public Class ctlOrderedCollectionBox
         RemoveHandler CType(Sender, CtlCollectionLine).RowDeleted, AddressOf Handle_RowDeleted
         RemoveHandler CType(Sender, CtlCollectionLine).MoveDown, AddressOf Handle_MoveDown
         RemoveHandler CType(Sender, CtlCollectionLine).MoveUp, AddressOf Handle_MoveUp
-        RemoveHandler CType(Sender, CtlCollectionLine).RowDeleted, AddressOf Handle_RowDeleted
 
         Dim iNode As WADcParameterInstance = CType(CType(CType(Sender, CtlCollectionLine).Tag, IWADParameterUC).UC.Tag, WADcParameterInstance)
         mPSParameter.DeleteRow(iNode)
@@ -545,10 +544,10 @@ Partial Public Class ctlOrderedCollectionBox
         ' This handler is added after EchoPriorUpdate, and handlers run in the order they were
         ' added, so outside listeners get PriorUpdate while the line is still the sample.
         Dim eLine As CtlCollectionLine = CType(e, CtlCollectionLine)
-        If eLine.fSampleLine = CtlCollectionLine.EnumLineType.Sample Then
-            eLine.fSampleLine = CType(IIf(mPSParameter.MDParam.isOrdered, CtlCollectionLine.EnumLineType.Numbered, CtlCollectionLine.EnumLineType.UnNumbered), CtlCollectionLine.EnumLineType)
+        If eLine.fLineType = CtlCollectionLine.EnumLineType.Sample Then
+            eLine.fLineType = CType(IIf(mPSParameter.MDParam.isOrdered, CtlCollectionLine.EnumLineType.Numbered, CtlCollectionLine.EnumLineType.UnNumbered), CtlCollectionLine.EnumLineType)
             Dim nd As WADcParameterInstance
-            CType(e, CtlCollectionLine).SetNumber((pnlPanelContent.Controls.Count + mLabelLineOffset).ToString, False)
+            eLine.SetNumber((pnlPanelContent.Controls.Count + mLabelLineOffset).ToString, False)
 
             Dim iUpdatedNode As WADcParameterInstance = CType(CType(eLine.Tag, System.Windows.Forms.Control).Tag, WADcParameterInstance)
             iUpdatedNode.MakeNonSampleRow()
@@ -705,7 +704,7 @@ Partial Public Class ctlOrderedCollectionBox
 
                 pnlLeftClipper.Height = Math.Max(MyBase.Height - pnlLeftClipper.Top, 3)
             End If
-            pnlLeftClipper.Height = Math.Max(MyBase.Height - pnlLeftClipper.Top - 0, 3)
+            pnlLeftClipper.Height = Math.Max(MyBase.Height - pnlLeftClipper.Top, 3)
         End If
 
     End Sub
@@ -717,44 +716,43 @@ Partial Public Class ctlOrderedCollectionBox
     ''' appear top to bottom, each with a row number equal to its ChildParams index.
     ''' </summary>
     Private Sub alignCollectionMembers()
-        Dim mli As Integer = 0
-        Dim mci As Integer = pnlPanelContent.Controls.Count - 1
+        Dim lLineIdx As Integer = 0
+        Dim lCtrlIdx As Integer = pnlPanelContent.Controls.Count - 1
         Dim iNode As WADcParameterInstance
         Dim ic As IWADParameterUC
         If mLabelLineOffset = 1 Then
             'Adjust Label Control Line 
-            ic = CType(pnlPanelContent.Controls.Item(mci), IWADParameterUC)
+            ic = CType(pnlPanelContent.Controls.Item(lCtrlIdx), IWADParameterUC)
             iNode = CType(CType(CType(ic, CtlCollectionLine).Tag, IWADParameterUC).UC.Tag, WADcParameterInstance)
-            Log.Trace.Assert(mPSParameter.ChildParams.IndexOf(iNode) = 0 AndAlso CType(ic, CtlCollectionLine).fSampleLine = CtlCollectionLine.EnumLineType.Label, "No information provided")
-            mci -= 1
+            Log.Trace.Assert(mPSParameter.ChildParams.IndexOf(iNode) = 0 AndAlso CType(ic, CtlCollectionLine).fLineType = CtlCollectionLine.EnumLineType.Label, "No information provided")
+            lCtrlIdx -= 1
         End If
         Dim iup As Integer
         ' Walks the lines from the top (the label line is already skipped) and the model positions
-        ' from 1. mci stops at 1, so the sample line at index 0 is never compared.
+        ' from 1. lCtrlIdx stops at 1, so the sample line at index 0 is never compared.
         For iup = 1 To mPSParameter.ChildParams.Count - 1
             Dim lLevelMatch As Boolean = False
             Do
-                If mci < 1 Then
+                If lCtrlIdx < 1 Then
                     Exit For
                 End If
-                ic = CType(pnlPanelContent.Controls.Item(mci), IWADParameterUC)
+                ic = CType(pnlPanelContent.Controls.Item(lCtrlIdx), IWADParameterUC)
                 iNode = CType(CType(CType(ic, CtlCollectionLine).Tag, IWADParameterUC).UC.Tag, WADcParameterInstance)
                 Dim ichildpos As Integer = mPSParameter.ChildParams.IndexOf(iNode)
                 If ichildpos = iup Then
-                    mci -= 1
+                    lCtrlIdx -= 1
                     lLevelMatch = False
                 ElseIf ichildpos > iup Then
                     'Insert a new Control after the Newly moved line
                     iNode = CType(mPSParameter.ChildParams.Item(iup), WADcParameterInstance)
                     AddLine(iNode, iup.ToString, False)
                     pnlPanelContent.Controls.SetChildIndex(pnlPanelContent.Controls.Item(0), pnlPanelContent.Controls.Count - mLabelLineOffset - iup)
-                    mci -= 0
                 Else
                     'Problem: ichildpos < iup
                     Log.Debug.Fail("Mismatch", "")
                     Log.Push("Mismatch in order " & ichildpos.ToString & "-" & iup.ToString)
                     lLevelMatch = False
-                    mci -= 1
+                    lCtrlIdx -= 1
                 End If
 
             Loop While lLevelMatch
@@ -769,32 +767,30 @@ Partial Public Class ctlOrderedCollectionBox
             If TypeOf ucpi Is IWADParameterUC Then
                 ic = CType(ucpi, IWADParameterUC)
                 If TypeOf ic Is CtlCollectionLine Then
-                    ucRowNr = pnlPanelContent.Controls.Count - mLabelLineOffset - mli
+                    ucRowNr = pnlPanelContent.Controls.Count - mLabelLineOffset - lLineIdx
                     iNode = CType(CType(CType(ic, CtlCollectionLine).Tag, IWADParameterUC).UC.Tag, WADcParameterInstance)
                     ncheck = mPSParameter.ChildParams.IndexOf(iNode)
                     If ncheck = 0 Then
-                        Log.Debug.Assert(mli = 0 AndAlso CType(ic, CtlCollectionLine).fSampleLine = CtlCollectionLine.EnumLineType.Sample OrElse (mLabelLineOffset = 1 AndAlso ucRowNr = 0 AndAlso CType(ic, CtlCollectionLine).fSampleLine = CtlCollectionLine.EnumLineType.Label), "No information provided", "")
+                        Log.Debug.Assert(lLineIdx = 0 AndAlso CType(ic, CtlCollectionLine).fLineType = CtlCollectionLine.EnumLineType.Sample OrElse (mLabelLineOffset = 1 AndAlso ucRowNr = 0 AndAlso CType(ic, CtlCollectionLine).fLineType = CtlCollectionLine.EnumLineType.Label), "No information provided", "")
                     Else
                         Log.Debug.Assert(ncheck = ucRowNr, "Misalignment in index!", "")
                     End If
                 End If
-                mli += 1
+                lLineIdx += 1
             End If
         Next
 
-        Dim il As Integer
         Dim ip As System.Windows.Forms.Control
         Dim iNum As Integer
         ' Appends lines for model rows that still have none. Example without a label line: the
-        ' sample plus 2 rows gives mli 3; a template plus 3 rows gives a count of 4, so node 3 is
+        ' sample plus 2 rows gives lLineIdx 3; a template plus 3 rows gives a count of 4, so node 3 is
         ' added as row 3.
-        Do While (mli - mLabelLineOffset) < mPSParameter.ChildParams.Count
-            il = mli
-            iNode = CType(mPSParameter.ChildParams.Item(mli - mLabelLineOffset), WADcParameterInstance)
-            iNum = mli - mLabelLineOffset
-            mli = il + AddLine(iNode, iNum.ToString, False)
+        Do While (lLineIdx - mLabelLineOffset) < mPSParameter.ChildParams.Count
+            iNode = CType(mPSParameter.ChildParams.Item(lLineIdx - mLabelLineOffset), WADcParameterInstance)
+            iNum = lLineIdx - mLabelLineOffset
+            lLineIdx += AddLine(iNode, iNum.ToString, False)
             ip = pnlPanelContent.Controls.Item(0)
-            Log.Debug.Assert(CType(CType(ip, CtlCollectionLine).Tag, System.Windows.Forms.Control).Tag Is CType(mPSParameter.ChildParams.Item(mli - 1 - mLabelLineOffset), WADcParameterInstance), "No information provided", "")
+            Log.Debug.Assert(CType(CType(ip, CtlCollectionLine).Tag, System.Windows.Forms.Control).Tag Is CType(mPSParameter.ChildParams.Item(lLineIdx - 1 - mLabelLineOffset), WADcParameterInstance), "No information provided", "")
             ' AddLine put the new line at index 0; moving it to 1 keeps the sample line at the
             ' bottom, just below it.
             pnlPanelContent.Controls.SetChildIndex(ip, 1)

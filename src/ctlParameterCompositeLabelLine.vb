@@ -28,7 +28,7 @@ Partial Friend Class ctlParameterCompositeLabelLine
     Private Property mColWidth As Int32
         Get
             ' needed for column layouts
-            Return CType((MyBase.Width \ mColumns) + 1, Int32)
+            Return (MyBase.Width \ mColumns) + 1
         End Get
         Set(ByVal value As Int32)
 
@@ -51,7 +51,7 @@ Partial Friend Class ctlParameterCompositeLabelLine
         ' Width must be set before SetNode, because the column width is derived from it.
         MyBase.Width = iWidth
 
-        MyBase.Height = iHeight + 0
+        MyBase.Height = iHeight
 
         mFirstColWidthRec = iFirstColWidth
 
@@ -211,7 +211,7 @@ Partial Friend Class ctlParameterCompositeLabelLine
         Else
             '
             '
-            Dim mCommand As IWADParameterUC
+            Dim mColumnUC As IWADParameterUC
             Dim yp As Int32 = mYP
             Dim colWidth As Int32 = mColWidth
             ' The step is the column width minus one, so neighbouring borders overlap. With a
@@ -220,24 +220,24 @@ Partial Friend Class ctlParameterCompositeLabelLine
             '
             ' get PS 
             '
-            mCommand = WADctlPropertiesTable.AddControl( _
+            mColumnUC = WADctlPropertiesTable.AddControl( _
                 Me, _
                 xp, _
                 yp, _
                 colWidth, _
                 mFirstColWidthRec, _
-                nd, 1, CType(True, Boolean), True, True)
+                nd, 1, True, True, True)
             ' The Echo handlers raise the event again with Me as sender, so the parent sees this
             ' line as the source. The args still hold the inner control.
-            AddHandler mCommand.PriorUpdate, AddressOf EchoPriorUpdate
-            AddHandler mCommand.PostUpdate, AddressOf EchoPostUpdate
-            AddHandler mCommand.DisplayParameterExplanation, AddressOf EchoDisplayParameterExplanation
+            AddHandler mColumnUC.PriorUpdate, AddressOf EchoPriorUpdate
+            AddHandler mColumnUC.PostUpdate, AddressOf EchoPostUpdate
+            AddHandler mColumnUC.DisplayParameterExplanation, AddressOf EchoDisplayParameterExplanation
             '
-            AddHandler mCommand.UCSizeChanged, AddressOf Handle_UCSizeChanged
+            AddHandler mColumnUC.UCSizeChanged, AddressOf Handle_UCSizeChanged
             '
             ' no further adjustments 
             '
-            mYPMax = CType(System.Math.Max(mYPMax, yp), Int32)
+            mYPMax = System.Math.Max(mYPMax, yp)
             '
         End If
         '
@@ -342,8 +342,6 @@ Partial Friend Class ctlParameterCompositeLabelLine
             ' later one moves one slot to the left.
             If TypeOf cX Is IWADParameterUC Then
                 CC = CType(cX, IWADParameterUC)
-                Dim XPos As Int32 = mYP
-                Dim W As Int32 = mColWidth
                 icXP = mXP + ((mColWidth - 1) * icCount)
                 CC.UC.Left = icXP
                 If icCount = Me.Controls.Count - 3 Then
@@ -381,16 +379,16 @@ Partial Friend Class ctlParameterCompositeLabelLine
         mPSParameter = iNewWPC
         '
         Dim mel As WADcParameterInstance
-        Dim mCount As Int32 = 0
+        Dim mChildIndex As Int32 = 0
         For Each mel In iNewWPC.ChildParams
             ' Each column was added at index 0 ahead of ctlLabel and btnMore, so the n-th child is
             ' paired with the n-th column counted back from Controls.Count - 3, as in
             ' Control_resized. Entries that are not IWADParameterUC are skipped.
-            If TypeOf Me.Controls(Me.Controls.Count - 3 - mCount) Is IWADParameterUC Then
-                CType(Me.Controls(Me.Controls.Count - 3 - mCount), IWADParameterUC).setNodeAgain(mel)
+            If TypeOf Me.Controls(Me.Controls.Count - 3 - mChildIndex) Is IWADParameterUC Then
+                CType(Me.Controls(Me.Controls.Count - 3 - mChildIndex), IWADParameterUC).setNodeAgain(mel)
             End If
             '
-            mCount += 1
+            mChildIndex += 1
         Next
         '
     End Sub

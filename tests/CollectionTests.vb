@@ -19,14 +19,14 @@ Public Class CollectionTests
 
     ''' <summary>Head texts of the rows and the sample row (the label line left out).</summary>
     Private Shared Function Heads(ByVal iBox As ctlOrderedCollectionBox) As String()
-        Return Lines(iBox).Where(Function(l) l.fSampleLine <> CtlCollectionLine.EnumLineType.Label).Select(Function(l) Head(l).Text).ToArray()
+        Return Lines(iBox).Where(Function(l) l.fLineType <> CtlCollectionLine.EnumLineType.Label).Select(Function(l) Head(l).Text).ToArray()
     End Function
 
     ''' <summary>Grid rows and model rows agree in order, numbers run 1..n, the heading keeps
     ''' its label and the count; returns the rows' FIELD values in document order.</summary>
     Private Shared Function Aligned(ByVal iHost As TestHost, ByVal iBox As ctlOrderedCollectionBox) As String()
         Dim lModel = iHost.Param("COLUMNS").ChildParams.Cast(Of WADcParameterInstance)().Skip(1).ToList()
-        Dim lRows = Lines(iBox).Where(Function(l) l.fSampleLine = CtlCollectionLine.EnumLineType.Numbered).ToList()
+        Dim lRows = Lines(iBox).Where(Function(l) l.fLineType = CtlCollectionLine.EnumLineType.Numbered).ToList()
         Assert.True(lModel.SequenceEqual(lRows.Select(Function(l) DirectCast(DirectCast(l.Tag, Control).Tag, WADcParameterInstance))), "grid and model order differ")
         Assert.Equal(Enumerable.Range(1, lModel.Count).Select(Function(i) i.ToString()).Concat({"*"}), Heads(iBox))
         Assert.Equal("Columns (" & lModel.Count & ")", iBox.txtLabel.Text)
@@ -39,7 +39,7 @@ Public Class CollectionTests
         BExRegistryServices.RegistrySetBool("WAD\Expansion", "FILTERS", True)
         Using host As New TestHost(TestHost.SamplePath)
             Dim cols = Box(host, "Columns"), fil = Box(host, "Filters")
-            Assert.Equal(CtlCollectionLine.EnumLineType.Label, Lines(cols)(0).fSampleLine)
+            Assert.Equal(CtlCollectionLine.EnumLineType.Label, Lines(cols)(0).fLineType)
             Assert.Equal({"REGION", "REVENUE"}, Aligned(host, cols))
             Dim lField = DirectCast(DirectCast(host.Param("COLUMNS").ChildParams(1), WADcParameterInstance).FirstChild, WADcParameterInstance)
             lField.setValue("AREA", False)
@@ -51,7 +51,7 @@ Public Class CollectionTests
             Dim lSample = Lines(cols).Last()
             DirectCast(TestHost.All(Of WADctlQSTextBox)(lSample).First(Function(t) t.Tag.ParamName = "FIELD"), TextBox).Text = "COST"
             Assert.Equal({"AREA", "REVENUE", "COST"}, Aligned(host, cols))
-            Assert.Equal(CtlCollectionLine.EnumLineType.Numbered, lSample.fSampleLine)
+            Assert.Equal(CtlCollectionLine.EnumLineType.Numbered, lSample.fLineType)
             Dim lTemplate = DirectCast(host.Param("COLUMNS").ChildParams(0), WADcParameterInstance)
             Assert.True(DirectCast(lTemplate.FirstChild, WADcParameterInstance).IsNotSet)
             ' The header's columns, left to right, are bound again to the new sample's children.
