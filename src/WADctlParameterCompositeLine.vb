@@ -47,7 +47,7 @@ Partial Class WADctlParameterCompositeLine
         Me.Top = iY
         Me.Left = iX
         MyBase.Width = iWidth
-        MyBase.Height = iHeight + 0
+        MyBase.Height = iHeight
         mFirstColWidthRec = iFirstColWidth
         Me.SetNode(iParam)
     End Sub
@@ -222,27 +222,25 @@ Partial Class WADctlParameterCompositeLine
     End Sub
 
     Private Sub Control_resized(ByVal e As Object, ByVal u As EventArgs) Handles Me.Resize
-        ' ct2 starts at the highest column index, assuming btnMore and ctlLabel are the only
+        ' lColIndex starts at the highest column index, assuming btnMore and ctlLabel are the only
         ' other children. It counts down, so the first editor met in Controls goes to the
         ' rightmost column and takes the width remainder.
-        Dim ct2 As Integer = Me.Controls.Count - 3
+        Dim lColIndex As Integer = Me.Controls.Count - 3
         For Each ix As Control In Me.Controls
             If TypeOf ix Is IWADParameterUC Then
-                Dim propvalidx As IWADParameterUC = DirectCast(ix, IWADParameterUC)
-                Dim cty As Integer = mYP
-                Dim ctx As Integer = mColWidth
-                Dim cpx As Integer = mXP + (mColWidth - 1) * ct2
-                propvalidx.UC.Left = cpx
-                If ct2 = Me.Controls.Count - 3 Then 'only last is expanded
+                Dim lUC As IWADParameterUC = DirectCast(ix, IWADParameterUC)
+                Dim cpx As Integer = mXP + (mColWidth - 1) * lColIndex
+                lUC.UC.Left = cpx
+                If lColIndex = Me.Controls.Count - 3 Then 'only last is expanded
                     ' This is whatever width the evenly stepped columns leave over. With width
                     ' 264 and 3 columns it is 264 - 88 * 3 = 0, so the last editor is 88 wide
                     ' and ends at 264.
                     Dim gap As Integer = MyBase.Width - (mColWidth - 1) * mColumns
-                    propvalidx.UC.Width = mColWidth + gap - 1
+                    lUC.UC.Width = mColWidth + gap - 1
                 Else
-                    propvalidx.UC.Width = mColWidth
+                    lUC.UC.Width = mColWidth
                 End If
-                ct2 -= 1
+                lColIndex -= 1
             End If
         Next ix
 
@@ -251,15 +249,14 @@ Partial Class WADctlParameterCompositeLine
     Friend Sub RefreshControl() Implements IWADParameterUC.RefreshControl
         For Each ix As Control In Me.Controls
             If TypeOf ix Is IWADParameterUC Then
-                Dim propvalidx As IWADParameterUC = DirectCast(ix, IWADParameterUC)
-                propvalidx.RefreshControl()
+                Dim lUC As IWADParameterUC = DirectCast(ix, IWADParameterUC)
+                lUC.RefreshControl()
             End If
         Next ix
     End Sub
 
     Friend Sub DetachNode() Implements IWADParameterUC.DetachNode
         Try
-            mPSParameter = Nothing
             mPSParameter = Nothing
         Catch ex As Exception
             Log.Debug.Exception(ex, Nothing)
@@ -278,9 +275,9 @@ Partial Class WADctlParameterCompositeLine
     Private Sub btnMore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMore.Click
         Dim dlgParam As New WADdlgParameterPopup()
         dlgParam.SetNode(mPSParameter, False)
-        AddHandler CType(dlgParam, IWADParameterUC).PriorUpdate, AddressOf EchoPriorUpdate
+        AddHandler dlgParam.PriorUpdate, AddressOf EchoPriorUpdate
         WADDialogStarter.ShowDialog(dlgParam, Nothing, Nothing, Nothing)
-        RemoveHandler CType(dlgParam, IWADParameterUC).PriorUpdate, AddressOf EchoPriorUpdate
+        RemoveHandler dlgParam.PriorUpdate, AddressOf EchoPriorUpdate
         dlgParam.DetachNode()
         dlgParam.Dispose()
     End Sub

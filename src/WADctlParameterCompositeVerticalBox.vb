@@ -295,7 +295,6 @@ Public Class WADctlParameterCompositeVerticalBox
         RemoveHandler CType(Sender, CtlCollectionLine).RowDeleted, AddressOf Handle_RowDeleted
         RemoveHandler CType(Sender, CtlCollectionLine).MoveDown, AddressOf Handle_MoveDown
         RemoveHandler CType(Sender, CtlCollectionLine).MoveUp, AddressOf Handle_MoveUp
-        RemoveHandler CType(Sender, CtlCollectionLine).RowDeleted, AddressOf Handle_RowDeleted
         Dim lNode As System.Xml.XmlNode = CType(CType(CType(Sender, CtlCollectionLine).Tag, IWADParameterUC).UC.Tag, XmlNode)
         ' The XML node goes first, then the control. The heights and row numbers are then rebuilt
         ' from the controls that remain.
@@ -307,11 +306,11 @@ Public Class WADctlParameterCompositeVerticalBox
 
     'Handle change of selection - if I como clicked then remove selection from all other line buttons
     Private Sub Handle_SelectionChanged(ByVal Sender As Object, ByVal eArgs As EventArgs)
-        Dim l As CtlCollectionLine = CType(Sender, CtlCollectionLine)
+        Dim lLine As CtlCollectionLine = CType(Sender, CtlCollectionLine)
         ' With Shift held the other rows keep their selection, which allows several rows to be
         ' selected.
         If (System.Windows.Forms.Control.ModifierKeys And Keys.Shift) <> 0 Then Exit Sub
-        AssureRadioSelection(l)
+        AssureRadioSelection(lLine)
     End Sub
     'Handle PrioUpdate just swallow it
     Private Sub Handle_PriorUpdate(ByVal e As Object, ByVal args As IPUCUpdateChangeEventArgs)
@@ -322,12 +321,12 @@ Public Class WADctlParameterCompositeVerticalBox
     ''' This clears every selected row except iObj, so at most that one stays selected.
     ''' </summary>
     Private Sub AssureRadioSelection(ByVal iObj As CtlCollectionLine)
-        Dim l As Control, lSel As Boolean
-        For Each l In pnlPanelContent.Controls
+        Dim lCtl As Control, lSel As Boolean
+        For Each lCtl In pnlPanelContent.Controls
             lSel = False
-            If IsSelectionButton(l, lSel) Then
-                If lSel And l IsNot iObj Then
-                    CType(l, CtlCollectionLine).Selected = False
+            If IsSelectionButton(lCtl, lSel) Then
+                If lSel And lCtl IsNot iObj Then
+                    CType(lCtl, CtlCollectionLine).Selected = False
                 End If
             End If
         Next
@@ -408,21 +407,21 @@ Public Class WADctlParameterCompositeVerticalBox
     End Sub
 
     Private Sub RenumberControls(ByVal iRefreshing As Boolean)
-        Dim l As Control
+        Dim lCtl As Control
         Dim lCnt As Integer = 0
         mYP = 0
-        For Each l In pnlPanelContent.Controls
-            If TypeOf l Is IWADParameterUC Then
-                Dim lct As IWADParameterUC = CType(l, IWADParameterUC)
-                If TypeOf lct Is CtlCollectionLine Then   'not generic for composite container
+        For Each lCtl In pnlPanelContent.Controls
+            If TypeOf lCtl Is IWADParameterUC Then
+                Dim lUC As IWADParameterUC = CType(lCtl, IWADParameterUC)
+                If TypeOf lUC Is CtlCollectionLine Then   'not generic for composite container
                     ' Rows are numbered from the end of the collection. The first control gets
                     ' Controls.Count, so with 3 controls the numbers run 3, 2, 1.
-                    CType(lct, CtlCollectionLine).SetNumber((pnlPanelContent.Controls.Count - lCnt).ToString, iRefreshing)
+                    CType(lUC, CtlCollectionLine).SetNumber((pnlPanelContent.Controls.Count - lCnt).ToString, iRefreshing)
                 End If
 
                 ' mYP becomes the summed height of the parameter controls. SetHeightFrommYP sizes
                 ' everything from it.
-                mYP += lct.UC.Height
+                mYP += lUC.UC.Height
                 lCnt += 1
             End If
         Next

@@ -68,8 +68,7 @@ Public Class WADctlParameterLine
             If RetVal > 20 Then
                 Return RetVal
             Else
-                RetVal = Me.Width \ 2
-                Return RetVal
+                Return Me.Width \ 2
             End If
 
         End Get
@@ -99,7 +98,7 @@ Public Class WADctlParameterLine
         Me.Width = iWidth
         ' This goes through MyBase because the shadowed Height setter throws for any value other
         ' than 16.
-        MyBase.Height = iHeight + 0
+        MyBase.Height = iHeight
         ' Both values must be stored before SetNode, which lays out the columns through
         ' mFirstColWidth.
         mFirstColWidthRec = iFirstColWidth
@@ -343,11 +342,11 @@ Public Class WADctlParameterLine
         RaiseEvent DisplayParameterExplanation(Me, New IParameterExplanationEventArgs(mPSParameter))
     End Sub
 
-    Private Sub ctlTSDD_TSDDGotFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ctlTSDD.GotFocus
+    Private Sub ctlTSDD_GotFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ctlTSDD.GotFocus
         RaiseEvent DisplayParameterExplanation(Me, New IParameterExplanationEventArgs(mPSParameter))
     End Sub
 
-    Private Sub ctlTSDD_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ctlTSDD.TSDDGotFocus
+    Private Sub ctlTSDD_TSDDGotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ctlTSDD.TSDDGotFocus
         RaiseEvent DisplayParameterExplanation(Me, New IParameterExplanationEventArgs(mPSParameter))
     End Sub
 

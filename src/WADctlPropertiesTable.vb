@@ -263,7 +263,7 @@ Public Class WADctlPropertiesTable
     Public Sub SetRootParameter(ByVal iParameterRoot As WADcParameterInstance, ByVal iWidth As Integer, ByVal iLevel As Integer)
         Dim ndchild As WADcParameterInstance
         ' Iteratio über alle Ebenen
-        If Not Me.lRenderGrid Then Exit Sub
+        If Not Me.mRenderGrid Then Exit Sub
         ' Alle Kinder unter den Vater hängen
         Try
             ' The layout suspended here is resumed inside SetSizeOfTheChildren, or directly on an
@@ -319,7 +319,7 @@ Public Class WADctlPropertiesTable
         End If
     End Sub
 
-    Private lRenderGrid As Boolean = True
+    Private mRenderGrid As Boolean = True
     Private mActualState As Boolean = False
 
     ''' <summary>
@@ -369,7 +369,7 @@ Public Class WADctlPropertiesTable
             ' The XPath starts with "//", so it searches the whole owning document rather than
             ' only below iXMLNode, and it takes the first element of the first parameterset it
             ' finds.
-            lcuparNode = CType(wadspaceNode.SelectSingleNode("//bi:parameterset/bi:*[1]", PSParameterSet.cNSMGR), System.Xml.XmlNode)
+            lcuparNode = wadspaceNode.SelectSingleNode("//bi:parameterset/bi:*[1]", PSParameterSet.cNSMGR)
             If lcuparNode Is Nothing Then
                 ' If no parameterset exists, the node itself is used when it is one of these
                 ' element kinds in the bisp namespace.
@@ -393,11 +393,11 @@ Public Class WADctlPropertiesTable
                 Exit Sub
             End If
 
-            Dim paramnOde As System.Xml.XmlNode
-            For Each paramnOde In paramnodes
+            Dim paramNode As System.Xml.XmlNode
+            For Each paramNode In paramnodes
                 ' The cast requires that the document's param nodes are WADcParameterInstance
                 ' objects. Any other node type throws here and is handled by the Catch below.
-                attrinst = DirectCast(paramnOde, WADcParameterInstance)
+                attrinst = DirectCast(paramNode, WADcParameterInstance)
                 newControl = WADctlPropertiesTable.AddControl(pnlChildren, mXP, mYP, mWidth, mFirstColWidthRec, attrinst, iLevel, False, False, False)
                 If Not newControl Is Nothing Then
                     AddHandler newControl.UCSizeChanged, AddressOf Handle_UCSizeChanged

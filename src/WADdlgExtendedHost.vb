@@ -62,7 +62,7 @@ Public Class WADdlgExtendedHost
         ' Setting the width raises Resize, but no child controls exist yet, so nothing is
         ' rearranged here.
         MyBase.Width = iWidth
-        MyBase.Height = iHeight + 0
+        MyBase.Height = iHeight
         ' This must be stored before SetNode, because AddColumn passes it to every child
         ' control it creates.
         mFirstColWidthRec = iFirstColWidth
@@ -190,11 +190,11 @@ Public Class WADdlgExtendedHost
             ' The column index times the column width gives the left edge: with width 264 and
             ' 3 columns, x is 0, 88 and 176.
             Dim iX = Me.mXP + Me.mColWidth * iCount
-            Dim uc As IWADParameterUC = WADctlPropertiesTable.AddControl(Me, iX, iY, iWidth, mFirstColWidthRec, nd, 0, True, True, False)
-            AddHandler uc.PriorUpdate, New IWADParameterUC.PriorUpdateEventHandler(AddressOf Me.EchoPriorUpdate)
-            AddHandler uc.PostUpdate, New IWADParameterUC.PostUpdateEventHandler(AddressOf Me.EchoPostUpdate)
-            AddHandler uc.DisplayParameterExplanation, New IWADParameterUC.DisplayParameterExplanationEventHandler(AddressOf Me.EchoDisplayParameterExplanation)
-            AddHandler uc.UCSizeChanged, New IWADParameterUC.UCSizeChangedEventHandler(AddressOf Handle_UCSizeChanged)
+            Dim lUC As IWADParameterUC = WADctlPropertiesTable.AddControl(Me, iX, iY, iWidth, mFirstColWidthRec, nd, 0, True, True, False)
+            AddHandler lUC.PriorUpdate, New IWADParameterUC.PriorUpdateEventHandler(AddressOf Me.EchoPriorUpdate)
+            AddHandler lUC.PostUpdate, New IWADParameterUC.PostUpdateEventHandler(AddressOf Me.EchoPostUpdate)
+            AddHandler lUC.DisplayParameterExplanation, New IWADParameterUC.DisplayParameterExplanationEventHandler(AddressOf Me.EchoDisplayParameterExplanation)
+            AddHandler lUC.UCSizeChanged, New IWADParameterUC.UCSizeChangedEventHandler(AddressOf Handle_UCSizeChanged)
             mYPMax = Math.Max(mYPMax, iY)
             Return 1
         End If
@@ -204,7 +204,7 @@ Public Class WADdlgExtendedHost
     End Sub
     Public Sub SetNode(ByVal iNode As WADcParameterInstance)
         If Not iNode Is Nothing Then
-            Dim ict As WADcParameterInstance
+            Dim lChild As WADcParameterInstance
             Me.mXP = 0
             Me.mYP = 0
             Dim sAllTexts As String = ""
@@ -212,11 +212,11 @@ Public Class WADdlgExtendedHost
             Me.mCount = 0
             Dim coll As ArrayList = iNode.ChildParams
             If Not coll Is Nothing Then
-                For Each ict In coll
+                For Each lChild In coll
                     Dim sAddedText As String = Nothing
                     ' The first pass only simulates, to count the columns and collect the
                     ' summary text before deciding on the layout.
-                    Dim iAdd As Integer = Me.AddColumn(ict, Me.mCount, True, sAddedText)
+                    Dim iAdd As Integer = Me.AddColumn(lChild, Me.mCount, True, sAddedText)
                     If iAdd > 0 Then
                         If sAllTexts <> String.Empty Then
                             sAllTexts &= ";"
@@ -229,9 +229,9 @@ Public Class WADdlgExtendedHost
                 ' added in the second pass.
                 Me.mColumns = Me.mCount
                 If mColumns = 0 Then
-                    ' After the loop, ict still holds the last item iterated, or Nothing when
+                    ' After the loop, lChild still holds the last item iterated, or Nothing when
                     ' the collection is empty.
-                    Log.Push("$Composite collection, no columns ! " & If(ict Is Nothing, String.Empty, ict.DEBUGSTRING))
+                    Log.Push("$Composite collection, no columns ! " & If(lChild Is Nothing, String.Empty, lChild.DEBUGSTRING))
                     Return
                 End If
                 ' Above the compact limit, no child controls are created; only the one-line
@@ -244,9 +244,9 @@ Public Class WADdlgExtendedHost
                 ' index for placement.
                 Me.mCount = 0
                 If Not coll Is Nothing Then
-                    For Each ict In coll
+                    For Each lChild In coll
                         Dim sAddedText As String = Nothing
-                        Me.mCount += AddColumn(ict, Me.mCount, False, sAddedText)
+                        Me.mCount += AddColumn(lChild, Me.mCount, False, sAddedText)
                     Next
                     MyBase.Height = Me.mYPMax
                 End If
@@ -258,20 +258,19 @@ Public Class WADdlgExtendedHost
     Private Sub Control_resized(ByVal e As Object, ByVal u As EventArgs) Handles MyBase.Resize
         'Sizing not really supported, but controls might already exist (effects !)
         'just arrange them
-        Dim uc As Control
+        Dim lCtl As Control
         ' Only IWADParameterUC children are counted, so btnMore and ctlLabel do not shift the
         ' column positions. Each column is added at index 0, so the index counts down from the
         ' last column to keep the children in their order. Only Left and Width are changed.
         Dim i As Integer = Me.mColumns - 1
-        For Each uc In Me.Controls
-            If TypeOf uc Is IWADParameterUC Then
-                Dim ucc As IWADParameterUC = DirectCast(uc, IWADParameterUC)
-                Dim iY As Integer = Me.mYP
+        For Each lCtl In Me.Controls
+            If TypeOf lCtl Is IWADParameterUC Then
+                Dim lUC As IWADParameterUC = DirectCast(lCtl, IWADParameterUC)
                 Dim iWidth As Integer = Me.mColWidth
                 Dim iX = Me.mXP + Me.mColWidth * i
 
-                ucc.UC.Left = iX
-                ucc.UC.Width = iWidth
+                lUC.UC.Left = iX
+                lUC.UC.Width = iWidth
                 i -= 1
             End If
 

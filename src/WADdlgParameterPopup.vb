@@ -12,7 +12,7 @@ Partial Public Class WADdlgParameterPopup
             ' Integer division with at least one column, so a column count of 0 cannot divide by
             ' zero. Example: width 700 with 2 columns gives 700 \ 2 - 10 = 340, and with 0 columns
             ' it gives 690.
-            Return CType(((MyBase.Width \ Math.Max(1, mColumns)) - 10), Integer)
+            Return (MyBase.Width \ Math.Max(1, mColumns)) - 10
         End Get
         Set(ByVal Value As Integer)
 
@@ -44,7 +44,7 @@ Partial Public Class WADdlgParameterPopup
         ' Height goes through MyBase because the shadowed Height setter throws for any value other
         ' than 16.
         MyBase.Width = iWidth
-        MyBase.Height = iHeight + 0
+        MyBase.Height = iHeight
         mFirstColWidthRec = iFirstColWidth
         SetNode(iParam, False)
     End Sub
@@ -146,20 +146,20 @@ Partial Public Class WADdlgParameterPopup
     Private Sub Control_resized(ByVal e As Object, ByVal u As EventArgs) Handles MyBase.Resize
         Dim ctl As Control
         Dim lPUC As IWADParameterUC
-        Dim X As Integer
+        Dim lColIndex As Integer
         Dim lX As Integer
 
-        X = 0
+        lColIndex = 0
         For Each ctl In Me.Controls
             If TypeOf (ctl) Is IWADParameterUC Then
                 lPUC = CType(ctl, IWADParameterUC)
                 ' Each parameter control is placed in its own column from left to right. Example:
                 ' with a column width of 340, the second control starts at mXP + 340.
-                lX = mXP + mColWidth * X
+                lX = mXP + mColWidth * lColIndex
 
                 lPUC.UC.Left = lX
                 lPUC.UC.Width = mColWidth
-                X += 1
+                lColIndex += 1
             End If
         Next
     End Sub
