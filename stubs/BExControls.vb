@@ -295,7 +295,7 @@ Namespace com.sap.bi.et.common.BExControls.BExBCTwoColumnDD
                 Text = If(iText, "")
                 Item = iItem
                 If Text = "" OrElse Text = Key Then
-                    mDisplay = If(Text = "", Key, Text)
+                    mDisplay = Key
                 ElseIf iMode = BExBCTwoColumnDropDown.EnumDDKeyValueMode.KeysAndValues Then
                     mDisplay = Key & " - " & Text
                 Else

@@ -18,7 +18,6 @@ Namespace com.sap.bi.et.wad.WADServices
         Public mF4Type As String
         ''' <summary>Not from the value help (made up from the parameter's own value).</summary>
         Public mArtificial As Boolean
-        Friend mDescription As String
 
         Public Function getKey() As String Implements IBExCBItemKeyText.getKey
             Return KeyValue
@@ -36,24 +35,21 @@ Namespace com.sap.bi.et.wad.WADServices
         ''' <summary>0 = found; bit 64 = no value help for this parameter.</summary>
         Public ResultSubrc As Integer
         Public ResultMessages As String = ""
-        Friend ReadOnly mName As String
         ''' <summary>Rows show "key - text" instead of the text alone.</summary>
         Friend ReadOnly mShowKeys As Boolean
 
         Public Sub New(ByVal iName As String, Optional ByVal iShowKeys As Boolean = False)
-            mName = iName
             mShowKeys = iShowKeys
         End Sub
 
-        ''' <summary>Adds a row and returns it. The counter, kind, id, flag and date arguments of
-        ''' the host's value help are not needed here.</summary>
+        ''' <summary>Adds a row and returns it. The counter, kind, id, description, flag and date
+        ''' arguments of the host's value help are not needed here.</summary>
         Public Overloads Function Add(ByVal iCounter As Long, ByVal iKind As Integer, ByVal iId As String, ByVal iKey As String,
                                       ByVal iText As String, ByVal iDescription As String, ByVal iFlag As Boolean, ByVal iDate As Date,
                                       ByVal iF4Type As String, ByVal iArtificial As Boolean) As WADKeyValue
             Dim lRow As New WADKeyValue()
             lRow.KeyValue = iKey
             lRow.Text = iText
-            lRow.mDescription = iDescription
             lRow.mF4Type = iF4Type
             lRow.mArtificial = iArtificial
             If String.IsNullOrEmpty(iText) Then
