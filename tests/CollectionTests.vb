@@ -85,11 +85,11 @@ Public Class CollectionTests
     <Fact>
     Public Sub ExpansionIsKeptPerExpansionKey()
         Dim lRow As String = "<bi:param name='R' type='String' label='Row'/>"
-        BExRegistryServices.RegistrySetBool("WAD\Expansion", "ISSUE6_A", False)
-        BExRegistryServices.RegistrySetBool("WAD\Expansion", "ISSUE6_B", True)
+        BExRegistryServices.RegistrySetBool("WAD\Expansion", "KEPT_GROUP_A", False)
+        BExRegistryServices.RegistrySetBool("WAD\Expansion", "KEPT_GROUP_B", True)
         Using host As New TestHost(TestHost.Wrap(
-            "<bi:param name='A' label='Alpha' group='ISSUE6_A' category='sscCtlCollectionBox'>" & lRow & lRow & "</bi:param>" &
-            "<bi:param name='B' label='Beta' group='ISSUE6_B' category='sscCtlCollectionBox'>" & lRow & lRow & "</bi:param>"))
+            "<bi:param name='A' label='Alpha' group='KEPT_GROUP_A' category='sscCtlCollectionBox'>" & lRow & lRow & "</bi:param>" &
+            "<bi:param name='B' label='Beta' group='KEPT_GROUP_B' category='sscCtlCollectionBox'>" & lRow & lRow & "</bi:param>"))
             Assert.Equal(16, Box(host, "Alpha").Height)
             Assert.True(Box(host, "Beta").Height > 16)
             Box(host, "Alpha").btnExpand.PerformClick()
